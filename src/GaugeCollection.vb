@@ -1,0 +1,46 @@
+''' <summary>
+''' Typed wrapper over CollectionBase that holds ChartSettings items.
+''' </summary>
+<System.Reflection.DefaultMember("Item")> _
+Friend NotInheritable Class GaugeCollection
+	Inherits CollectionBase
+
+#Region "Members Methods"
+	Public Sub New()
+
+	End Sub
+
+	Public Function GetGauge(ByVal index As Integer) As ChartSettings
+		Return DirectCast(List(index), ChartSettings)
+	End Function
+
+	Public Sub SetGauge(ByVal index As Integer, ByVal item As ChartSettings)
+		List(index) = item
+	End Sub
+
+	Public Function AddGauge(ByVal gauge As ChartSettings) As Integer
+		' Returns the index at which the item was added.
+		Return List.Add(gauge)
+	End Function
+
+	Public Function IndexOfGauge(ByVal gauge As ChartSettings) As Integer
+		' Returns -1 when the item is absent.
+		Return List.IndexOf(gauge)
+	End Function
+
+	Public Sub InsertGauge(ByVal index As Integer, ByVal gauge As ChartSettings)
+		List.Insert(index, gauge)
+	End Sub
+
+	Public Sub RemoveGauge(ByVal gauge As ChartSettings)
+		' CollectionBase throws ArgumentException when the item is not in the list.
+		List.Remove(gauge)
+	End Sub
+
+	Public Function ContainsGauge(ByVal gauge As ChartSettings) As Boolean
+		Return List.Contains(gauge)
+	End Function
+#End Region
+
+
+End Class

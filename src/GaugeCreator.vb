@@ -1,0 +1,423 @@
+Imports System.ComponentModel
+Imports System.Drawing.Design
+Imports System.Drawing.Drawing2D
+Imports System.Drawing.Imaging
+
+#Region " Image Arc Gauge "
+
+''' <summary>Represents an arc gauge that is filled with an image or a colour</summary>
+<TypeConverter(GetType(ElementPropertyConverter))> _
+Friend NotInheritable Class ImageArcGauge : Inherits PointerGauge
+
+#Region " Variables "
+
+    Private _innerRadius As Single
+    Private _imageFile As String
+    Private _image As Bitmap
+
+#End Region
+
+#Region " Constructor "
+
+    ''' <summary>
+    ''' Checks the angle and value ranges, then caches the bounding box from the centre and radius.
+    ''' Throws on a bad start angle, rotation or value range.
+    ''' </summary>
+    Private Sub New(ByVal name As String, ByVal direction As String, ByVal x As Integer, ByVal y As Integer, ByVal radius As Single, ByVal radiusInner As Single, ByVal degreesStart As Integer, ByVal degreesRotate As Integer, ByVal valueStart As Double, ByVal valueEnd As Double, ByVal clipRectangle As Rectangle, ByVal clipEnabled As Boolean, ByVal capImageFile As String, ByVal imagePath As String, ByVal anticlockwise As Boolean, ByVal logRef As String)
+
+        Me.GaugeName = name
+        Me.SetDirection(direction)
+        Me.SetLogReference(logRef)
+        Me._centerX = x
+        Me._centerY = y
+        Me._radius = radius
+        ' If imagePath ends with one of four resolved suffixes it is taken as an image file and
+        ' the pen is parsed from an empty spec; any other text is parsed as the pen itself.
+        If imagePath.ToLower().EndsWith(StringResolver.Resolve(-858191494)) OrElse _
+           imagePath.ToLower().EndsWith(StringResolver.Resolve(-858191539)) OrElse _
+           imagePath.ToLower().EndsWith(StringResolver.Resolve(-858191536)) OrElse _
+           imagePath.ToLower().EndsWith(StringResolver.Resolve(-858191525)) Then
+            Me.ImageFile = imagePath
+            Me._pen = ParseHelpers.ParsePen(String.Empty)
+        Else
+            Me._pen = ParseHelpers.ParsePen(imagePath)
+        End If
+        If Me._innerRadius > Me._radius Then
+            Throw New Exception(StringResolver.Resolve(-858191442))
+        End If
+        Me._innerRadius = radiusInner
+        ' The start angle must lie in (-360, 360], so -360 is rejected and 360 is allowed.
+        If degreesStart <= -360 Or degreesStart > 360 Then
+            Throw New Exception(StringResolver.Resolve(-858191471))
+        End If
+        Me._startDegrees = degreesStart
+        ' The rotation must lie in [0, 360], so the arc never covers more than a full circle.
+        If degreesRotate < 0 Or degreesRotate > 360 Then
+            Throw New Exception(StringResolver.Resolve(-858191423))
+        End If
+        Me._rotateDegrees = degreesRotate
+        ' valueStart must be strictly below valueEnd. This also keeps the divisor in DrawGauge
+        ' above zero.
+        If valueStart >= valueEnd Then
+            Throw New Exception(StringResolver.Resolve(-858191331))
+        End If
+        Me._valueStart = valueStart
+        Me._valueEnd = valueEnd
+        Me.CapImage = capImageFile
+        Me._clipRectangle = clipRectangle
+        Me._clipEnabled = clipEnabled
+        Me._anticlockwise = anticlockwise
+        ' The box is the square around the centre, e.g. x = 200 and radius = 50 give origin 150
+        ' and diameter 100.
+        Me._originX = CInt(x - radius)
+        Me._originY = CInt(y - radius)
+        Me._diameter = CInt(2.0F * radius)
+        Me._boundsDiameter = Me._diameter
+        ' GaugeName and SetLogReference above flag a redraw, so the flag is cleared last to leave
+        ' a new gauge unflagged.
+        Me.SetRedrawNeeded(False)
+
+    End Sub
+
+#End Region
+
+#Region " Properties "
+
+    Public Overrides ReadOnly Property GaugeTypeName() As String
+        Get
+            Return StringResolver.Resolve(-858191517)
+        End Get
+    End Property
+
+    <Description("Inner Radius of the gauge"), _
+     DisplayName("Inner Radius")> _
+    Public Property InnerRadius() As Single
+        Get
+            Return _innerRadius
+        End Get
+        Set(ByVal value As Single)
+            ' A redraw is flagged only when the value changes.
+            If _innerRadius <> value Then
+                _innerRadius = value
+                SetRedrawNeeded(True)
+            End If
+        End Set
+    End Property
+
+    <Category(""), _
+     Editor(GetType(ParseHelpers.OpenFilteredFileName), GetType(UITypeEditor)), _
+     Description("Browse and select the image file.")> _
+    Public Property ImageFile() As String
+        Get
+            Return _imageFile
+        End Get
+        Set(ByVal value As String)
+            _imageFile = value
+        End Set
+    End Property
+
+#End Region
+
+#Region " Serializing "
+
+    ''' <summary>Returns the string that represents this gauge in a gauge file.</summary>
+    ''' <returns>System.String</returns>
+    Friend Overrides Function ToLogLine() As String
+        ' The array holds 23 fields, indexes 0 to 22. Index 22 is never set, and String.Join
+        ' writes Nothing as an empty field.
+        Dim parts As String() = New String(22) {}
+        parts(0) = GaugeTypeName
+        parts(1) = GaugeName
+        parts(2) = LogReference
+        parts(3) = Location.X.ToString()
+        parts(4) = Location.Y.ToString()
+        parts(5) = GaugeSize.ToString()
+        parts(6) = InnerRadius.ToString()
+        parts(7) = GaugeDegreesStart.ToString()
+        parts(8) = GaugeDegreesRotate.ToString()
+        parts(9) = GaugeValueStart.ToString()
+        parts(10) = GaugeValueEnd.ToString()
+        parts(11) = CapImage
+        parts(12) = ClipRegionEnabled
+        parts(13) = ClipRegionRectangle.X.ToString()
+        parts(14) = ClipRegionRectangle.Y.ToString()
+        parts(15) = ClipRegionRectangle.Width.ToString()
+        parts(16) = ClipRegionRectangle.Height.ToString()
+        ' With no image, field 17 holds the pen's R, G and B values and its width, joined by a
+        ' resolved separator. With an image, it holds the file name.
+        If _image Is Nothing Then
+            parts(17) = _pen.Color.R.ToString() & StringResolver.Resolve(-858191284) & _
+                        _pen.Color.G.ToString() & StringResolver.Resolve(-858191284) & _
+                        _pen.Color.B.ToString() & StringResolver.Resolve(-858191284) & _
+                        _pen.Width.ToString()
+        Else
+            parts(17) = _imageFile
+        End If
+        parts(18) = IsAnticlockWise
+        parts(19) = String.Empty
+        parts(20) = String.Empty
+        parts(21) = ParseHelpers.EncodeNewlines(GetLogReference())
+        Return String.Join(StringResolver.Resolve(-858190943), parts)
+    End Function
+
+#End Region
+
+#Region " Drawing "
+
+    Friend Overrides Sub DrawGauge(ByRef g As Graphics)
+        Dim fraction, value As Double
+        Dim unit As ParseHelpers.ValueUnit = _valueUnit
+        ' Milli units are scaled down, so a raw 1500 is drawn as 1.5.
+        If unit = ParseHelpers.ValueUnit.Milli Then
+            value = _currentValue * 0.001
+        Else
+            value = _currentValue
+        End If
+        ' Values above _valueEnd are capped so the sweep never goes past _rotateDegrees.
+        If value > _valueEnd Then
+            value = _valueEnd
+        End If
+        ' With start 0, end 100, value 25 and rotation 270, fraction is 0.25 and the sweep is 67.5
+        ' degrees. Anticlockwise turns this into 0.75, a sweep of 202.5 degrees.
+        fraction = (value - _valueStart) / (_valueEnd - _valueStart)
+        If _anticlockwise Then
+            fraction = 1.0 - fraction
+        End If
+        Dim arcRect As Rectangle
+        If _image IsNot Nothing Then
+            Using imageBrush As New TextureBrush(_image, WrapMode.Clamp)
+                ' The texture is shifted to the gauge's top-left corner so the image lines up with
+                ' the gauge box and not with the surface origin.
+                imageBrush.TranslateTransform(CSng(_originX), CSng(_originY))
+                Using path As New GraphicsPath()
+                    path.StartFigure()
+                    arcRect = New Rectangle(CInt(_centerX - _radius), CInt(_centerY - _radius), CInt(2.0F * _radius), CInt(2.0F * _radius))
+                    ' GDI+ measures arc angles clockwise from three o'clock, so subtracting 90
+                    ' makes a start of 0 point to twelve o'clock.
+                    path.AddArc(arcRect, CSng(_startDegrees - 90), CSng(fraction * _rotateDegrees))
+                    ' The outer arc is reversed so that it ends at the start angle. The inner arc
+                    ' then runs forward, and CloseFigure joins the two ends into a filled ring
+                    ' segment.
+                    path.Reverse()
+                    arcRect = New Rectangle(CInt(_centerX - _innerRadius), CInt(_centerY - _innerRadius), CInt(2.0F * _innerRadius), CInt(2.0F * _innerRadius))
+                    path.AddArc(arcRect, CSng(_startDegrees - 90), CSng(fraction * _rotateDegrees))
+                    path.CloseFigure()
+                    g.FillPath(imageBrush, path)
+                End Using
+            End Using
+        Else
+            Using path As New GraphicsPath()
+                path.StartFigure()
+                arcRect = New Rectangle(CInt(_centerX - _radius), CInt(_centerY - _radius), CInt(2.0F * _radius), CInt(2.0F * _radius))
+                path.AddArc(arcRect, CSng(_startDegrees - 90), CSng(fraction * _rotateDegrees))
+                path.Reverse()
+                arcRect = New Rectangle(CInt(_centerX - _innerRadius), CInt(_centerY - _innerRadius), CInt(2.0F * _innerRadius), CInt(2.0F * _innerRadius))
+                path.AddArc(arcRect, CSng(_startDegrees - 90), CSng(fraction * _rotateDegrees))
+                path.CloseFigure()
+                g.FillPath(_pen.Brush, path)
+            End Using
+        End If
+        If _capImage IsNot Nothing Then
+            Dim attributes As New ImageAttributes()
+            ' Pure red pixels in the cap image are drawn transparent.
+            attributes.SetColorKey(Color.FromArgb(255, 0, 0), Color.FromArgb(255, 0, 0))
+            ' The cap is centred on the gauge centre at its own pixel size.
+            Dim capRect As New Rectangle(CInt(_centerX - _capImage.Width / 2), CInt(_centerY - _capImage.Height / 2), _capImage.Width, _capImage.Height)
+            g.DrawImage(_capImage, capRect, 0, 0, _capImage.Width, _capImage.Height, GraphicsUnit.Pixel, attributes)
+        End If
+    End Sub
+
+#End Region
+
+End Class
+
+#End Region
+
+#Region " Gauge List Utilities "
+
+Friend Module GaugeListUtilities
+
+    ''' <summary>
+    ''' Exchanges two entries in place. Swapping an index with itself changes nothing, and an index
+    ''' out of range throws from the list indexer.
+    ''' </summary>
+    Public Sub SwapItems(ByRef gauges As List(Of GaugeBase), ByVal x As Integer, ByVal y As Integer)
+
+        Dim tmp As GaugeBase = gauges(x)
+        gauges(x) = gauges(y)
+        gauges(y) = tmp
+
+    End Sub
+
+End Module
+
+#End Region
+
+#Region " Base Class Gauge "
+
+''' <summary>Represents some base properties which each Gauge has</summary>
+Friend MustInherit Class GaugeBase
+
+#Region " Variables "
+
+    Protected _gaugeName As String
+    Private _logReference As String
+    Private _directionName As String
+    Friend _currentValue As Double
+    Friend _secondaryValue As Double
+    Friend _diameter As Integer
+    Friend _boundsDiameter As Integer
+    Friend _originY As Integer
+    Friend _originX As Integer
+    Friend _valueUnits As ParseHelpers.HitZone
+    Friend _valueUnit As ParseHelpers.ValueUnit
+    Friend _isEnabled As Boolean
+    Friend _isSelected As Boolean
+    Friend _isLocked As Boolean
+    Friend _extraWidth As Integer
+    Friend _extraHeight As Integer
+    Friend _extraScale As Double
+    Private _redrawNeeded As Boolean
+
+#End Region
+
+#Region " Abstract members "
+
+    Friend MustOverride Function ToLogLine() As String
+
+    <[ReadOnly](True), _
+     Browsable(False), _
+     Description("Gauge Type Name."), _
+     DisplayName("Gauge Type Name.")> _
+    Public MustOverride ReadOnly Property GaugeTypeName() As String
+
+    Friend MustOverride Sub DrawGauge(ByRef g As Graphics)
+
+#End Region
+
+#Region " API "
+
+    Private Declare Ansi Function CreateFont Lib "gdi32" Alias "CreateFontA" (ByVal height As Integer, ByVal width As Integer, ByVal escapement As Integer, ByVal orientation As Integer, ByVal weight As Integer, ByVal italic As UInteger, ByVal underline As UInteger, ByVal strikeOut As UInteger, ByVal charSet As Integer, ByVal outputPrecision As UInteger, ByVal clipPrecision As UInteger, ByVal quality As UInteger, ByVal pitchAndFamily As UInteger, ByVal faceName As String) As IntPtr
+
+    Private Declare Ansi Function DeleteObject Lib "gdi32" (ByVal hObject As IntPtr) As Boolean
+
+#End Region
+
+#Region " Constructor "
+
+    Protected Sub New()
+    End Sub
+
+#End Region
+
+#Region " Properties, GUI "
+
+    <DisplayName("Gauge Name"), _
+     Description("Name of the gauge.")> _
+    Public Property GaugeName() As String
+        Get
+            Return _gaugeName
+        End Get
+        Set(ByVal value As String)
+            _gaugeName = value
+            SetRedrawNeeded(True)
+        End Set
+    End Property
+
+    Public Function GetLogReference() As String
+        Return _logReference
+    End Function
+
+    Public Sub SetLogReference(ByVal value As String)
+        ' A redraw is flagged only on change, whereas GaugeName flags one on every set.
+        If _logReference <> value Then
+            _logReference = value
+            SetRedrawNeeded(True)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The default value range is 0 to 255. Subclasses may override it.
+    ''' </summary>
+    Public Overridable Function GetMinimumValue() As Double
+        Return 0.0
+    End Function
+
+    Public Overridable Function GetMaximumValue() As Double
+        Return 255.0
+    End Function
+
+    Friend Function IsRedrawNeeded() As Boolean
+        Return _redrawNeeded
+    End Function
+
+    Friend Sub SetRedrawNeeded(ByVal value As Boolean)
+        _redrawNeeded = value
+    End Sub
+
+    Friend Function GetDirectionName() As String
+        Return _directionName
+    End Function
+
+    ''' <summary>
+    ''' The value unit is derived from the direction name, and any name not listed gives None. The
+    ''' name is stored in every case.
+    ''' </summary>
+    Friend Sub SetDirection(ByVal value As String)
+        Select Case value
+            Case StringResolver.Resolve(-858190200), StringResolver.Resolve(-858190190), StringResolver.Resolve(-858190111), StringResolver.Resolve(-858190093), StringResolver.Resolve(-858190144)
+                _valueUnit = ParseHelpers.ValueUnit.Milli
+            Case StringResolver.Resolve(-858190123)
+                _valueUnit = ParseHelpers.ValueUnit.Kilo
+            Case StringResolver.Resolve(-858190119)
+                _valueUnit = ParseHelpers.ValueUnit.Mega
+            Case Else
+                _valueUnit = ParseHelpers.ValueUnit.None
+        End Select
+        _directionName = value
+    End Sub
+
+    Friend Overridable Sub Translate(ByVal dx As Integer, ByVal dy As Integer)
+        _originX += dx
+        _originY += dy
+    End Sub
+
+    ''' <summary>
+    ''' dWidth changes _diameter and dHeight changes _boundsDiameter, so the two can differ after
+    ''' this call.
+    ''' </summary>
+    Friend Overridable Sub Offset(ByVal dx As Integer, ByVal dy As Integer, ByVal dWidth As Integer, ByVal dHeight As Integer)
+        _originX += dx
+        _originY += dy
+        _diameter += dWidth
+        _boundsDiameter += dHeight
+    End Sub
+
+    Friend Overridable Function GetBinding() As ParseHelpers.TextLayoutOptions
+        Return Nothing
+    End Function
+
+    Friend Overridable Sub SetBinding(ByVal value As ParseHelpers.TextLayoutOptions)
+    End Sub
+
+#End Region
+
+#Region " Drawing helpers "
+
+    Protected Shared Sub DrawText(ByRef g As Graphics, ByRef text As String, ByRef layout As RectangleF, ByVal fontHeight As Integer, ByVal textColor As Color, ByVal style As Integer, ByVal alignment As StringAlignment)
+        Dim hFont As IntPtr
+        Dim format As New StringFormat()
+        format.Alignment = alignment
+        ' Height is fontHeight and weight is 500, with all other options at zero and the face name
+        ' resolved.
+        hFont = CreateFont(fontHeight, 0, 0, 0, 500, 0, 0, 0, 0, 0, 0, 0, 0, StringResolver.Resolve(-858190557))
+        g.DrawString(text, Font.FromHfont(hFont), New SolidBrush(textColor), layout, format)
+        ' CreateFont returns an unmanaged GDI handle, so it is released here after drawing.
+        DeleteObject(hFont)
+    End Sub
+
+#End Region
+
+End Class
+
+#End Region
