@@ -34,6 +34,13 @@ NotInheritable Class ButtonGauge
 
     End Sub
 
+    ''' <summary>Reads the 12 fields in the order ToLogLine writes them; field 11 is empty.</summary>
+    Public Sub New(ByVal rowstring() As String)
+        Me.New(rowstring(1), rowstring(2), rowstring(3), _
+               New RectangleF(ParseHelpers.ParseInteger(rowstring(4)), ParseHelpers.ParseInteger(rowstring(5)), ParseHelpers.ParseInteger(rowstring(6)), ParseHelpers.ParseInteger(rowstring(7))), _
+               ParseHelpers.ParseInteger(rowstring(8)), ParseHelpers.ParseInteger(rowstring(9)), ParseHelpers.DecodeNewlines(rowstring(10)))
+    End Sub
+
     Public Overrides ReadOnly Property GaugeTypeName() As String
         Get
             Return StringResolver.Resolve(-858191018)

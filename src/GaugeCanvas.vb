@@ -749,6 +749,28 @@ Friend NotInheritable Class GaugeCanvas
         End If
     End Sub
 
+    Friend Shared Sub AddHoverEntered(ByVal handler As HoverEnteredHandler)
+        AddHandler HoverEntered, handler
+    End Sub
+    Friend Shared Sub AddHoverLeft(ByVal handler As HoverLeftHandler)
+        AddHandler HoverLeft, handler
+    End Sub
+    Friend Shared Sub AddGaugeSelected(ByVal handler As SelectedHandler)
+        AddHandler GaugeSelected, handler
+    End Sub
+    Friend Shared Sub AddGaugeDeselected(ByVal handler As DeselectedHandler)
+        AddHandler GaugeDeselected, handler
+    End Sub
+    Friend Shared Sub AddGaugeMoved(ByVal handler As MovedHandler)
+        AddHandler GaugeMoved, handler
+    End Sub
+    Friend Shared Sub AddGaugeAdded(ByVal handler As AddedHandler)
+        AddHandler GaugeAdded, handler
+    End Sub
+    Friend Shared Sub AddGaugeRemoved(ByVal handler As RemovedHandler)
+        AddHandler GaugeRemoved, handler
+    End Sub
+
     Friend Delegate Sub SelectedHandler(ByVal gauge As GaugeBase)
     Friend Delegate Sub RemovedHandler(ByVal gauge As GaugeBase)
     Friend Delegate Sub AddedHandler(ByVal gauge As GaugeBase)

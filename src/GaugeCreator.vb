@@ -79,6 +79,19 @@ Friend NotInheritable Class ImageArcGauge : Inherits PointerGauge
 
     End Sub
 
+    ''' <summary>
+    ''' Reads the 23 fields in the order ToLogLine writes them. Field 17 is the image file name or
+    ''' the pen, told apart by the constructor above; 19, 20 and 22 are empty.
+    ''' </summary>
+    Public Sub New(ByVal rowstring() As String)
+        Me.New(rowstring(1), rowstring(2), ParseHelpers.ParseInteger(rowstring(3)), ParseHelpers.ParseInteger(rowstring(4)), _
+               CSng(rowstring(5)), CSng(rowstring(6)), ParseHelpers.ParseInteger(rowstring(7)), ParseHelpers.ParseInteger(rowstring(8)), _
+               CDbl(rowstring(9)), CDbl(rowstring(10)), _
+               New Rectangle(ParseHelpers.ParseInteger(rowstring(13)), ParseHelpers.ParseInteger(rowstring(14)), ParseHelpers.ParseInteger(rowstring(15)), ParseHelpers.ParseInteger(rowstring(16))), _
+               ParseHelpers.IsAffirmative(rowstring(12)), rowstring(11), rowstring(17), ParseHelpers.IsAffirmative(rowstring(18)), _
+               ParseHelpers.DecodeNewlines(rowstring(21)))
+    End Sub
+
 #End Region
 
 #Region " Properties "

@@ -88,3 +88,38 @@ Friend NotInheritable Class GaugeOptionsConverter : Inherits TypeConverter
 End Class
 
 #End Region
+
+#Region " Element Editors "
+
+''' <summary>Lists the properties of a ButtonGauge: name first, then as ToLogLine writes them.</summary>
+Friend NotInheritable Class AxisElementConverter : Inherits TypeConverter
+
+    Public Overrides Function GetPropertiesSupported(ByVal context As System.ComponentModel.ITypeDescriptorContext) As Boolean
+        Return True
+    End Function
+
+    Public Overrides Function GetProperties(ByVal context As System.ComponentModel.ITypeDescriptorContext, ByVal value As Object, ByVal attributes() As System.Attribute) As System.ComponentModel.PropertyDescriptorCollection
+        Dim pdc As PropertyDescriptorCollection = TypeDescriptor.GetProperties(GetType(ButtonGauge), attributes)
+        Return pdc.Sort(New String() {"GaugeName", "ButtonImage", "ActionName", "ClickArea", "LabelPosition"})
+    End Function
+
+End Class
+
+''' <summary>Lists the properties of an ImageArcGauge: name first, then as ToLogLine writes them.</summary>
+Friend NotInheritable Class ElementPropertyConverter : Inherits TypeConverter
+
+    Public Overrides Function GetPropertiesSupported(ByVal context As System.ComponentModel.ITypeDescriptorContext) As Boolean
+        Return True
+    End Function
+
+    Public Overrides Function GetProperties(ByVal context As System.ComponentModel.ITypeDescriptorContext, ByVal value As Object, ByVal attributes() As System.Attribute) As System.ComponentModel.PropertyDescriptorCollection
+        Dim pdc As PropertyDescriptorCollection = TypeDescriptor.GetProperties(GetType(ImageArcGauge), attributes)
+        Return pdc.Sort(New String() {"GaugeName", "LogReference", "Location", "GaugeSize", "InnerRadius", _
+                                      "GaugeDegreesStart", "GaugeDegreesRotate", "GaugeValueStart", "GaugeValueEnd", _
+                                      "CapImage", "ClipRegionEnabled", "ClipRegionRectangle", "ImageFile", _
+                                      "GaugeColor", "GaugePen", "IsAnticlockWise"})
+    End Function
+
+End Class
+
+#End Region

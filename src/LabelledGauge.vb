@@ -30,6 +30,48 @@ Friend Class LabelledGauge
     Private _showUnits As Boolean
     Private _decimalPlaces As Integer
 
+    ''' <summary>Reads the 27 fields in the order ToLogLine writes them; field 26 is empty.</summary>
+    Public Sub New(ByVal rowstring() As String)
+        Me.New(rowstring, True)
+        PeakOffset = New Point(ParseHelpers.ParseInteger(rowstring(21)), ParseHelpers.ParseInteger(rowstring(22)))
+        PeakValueFontSize = ParseHelpers.ParseInteger(rowstring(23))
+        PeakValueAlignment = [Enum].Parse(GetType(StringAlignment), rowstring(24))
+        SetLogReference(ParseHelpers.DecodeNewlines(rowstring(25)))
+        SetRedrawNeeded(False)
+    End Sub
+
+    ''' <summary>
+    ''' Reads fields 0 to 19, which every labelled layout shares, and the peak choice in field 20 when
+    ''' the layout has one. Sizes and positions come before the offsets relative to them.
+    ''' </summary>
+    Protected Sub New(ByVal rowstring() As String, ByVal hasPeak As Boolean)
+        GaugeName = rowstring(1)
+        LogReference = rowstring(2)
+        GaugePosition = New Point(ParseHelpers.ParseInteger(rowstring(3)), ParseHelpers.ParseInteger(rowstring(4)))
+        GaugeSize = New Size(ParseHelpers.ParseInteger(rowstring(5)), ParseHelpers.ParseInteger(rowstring(6)))
+        ShowLabel = rowstring(7)
+        LabelName = rowstring(8)
+        LabelPosition = New Point(ParseHelpers.ParseInteger(rowstring(9)), ParseHelpers.ParseInteger(rowstring(10)))
+        LabelFontSize = ParseHelpers.ParseInteger(rowstring(11))
+        ShowUnits = rowstring(12)
+        UnitsName = rowstring(13)
+        UnitsPosition = New Point(ParseHelpers.ParseInteger(rowstring(14)), ParseHelpers.ParseInteger(rowstring(15)))
+        UnitFontSize = ParseHelpers.ParseInteger(rowstring(16))
+        TextAlignment = [Enum].Parse(GetType(StringAlignment), rowstring(17))
+        DisplayValueFontSize = ParseHelpers.ParseInteger(rowstring(18))
+        DecimalPlaces = ParseHelpers.ParseInteger(rowstring(19))
+        If hasPeak Then
+            ShowPeakOptions = rowstring(20)
+        End If
+        ' Nothing else sets the text colours, so the text is drawn white as TriggerGauge draws its
+        ' value.
+        _valueColor = Color.White
+        _labelColor = Color.White
+        _unitsColor = Color.White
+        _peakColor = Color.White
+        SetRedrawNeeded(False)
+    End Sub
+
     Public Overrides ReadOnly Property GaugeTypeName As String
         Get
             Return StringResolver.Resolve(-858193264)

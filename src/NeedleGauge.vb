@@ -61,6 +61,18 @@ Friend NotInheritable Class NeedleGauge
         'Let everyone know
         SetRedrawNeeded(False)
     End Sub
+
+    ''' <summary>
+    ''' Reads the 22 fields in the order ToLogLine writes them; 18, 19 and 21 are empty.
+    ''' </summary>
+    Public Sub New(ByVal rowstring() As String)
+        Me.New(rowstring(1), rowstring(2), _
+               ParseHelpers.ParseInteger(rowstring(3)), ParseHelpers.ParseInteger(rowstring(4)), CSng(rowstring(5)), _
+               ParseHelpers.ParseInteger(rowstring(6)), ParseHelpers.ParseInteger(rowstring(7)), CDbl(rowstring(8)), CDbl(rowstring(9)), _
+               New Rectangle(ParseHelpers.ParseInteger(rowstring(12)), ParseHelpers.ParseInteger(rowstring(13)), ParseHelpers.ParseInteger(rowstring(14)), ParseHelpers.ParseInteger(rowstring(15))), _
+               ParseHelpers.IsAffirmative(rowstring(11)), rowstring(10), rowstring(16), ParseHelpers.IsAffirmative(rowstring(17)), _
+               ParseHelpers.DecodeNewlines(rowstring(20)))
+    End Sub
 #End Region
 #Region "Class-Library"
     Public Overrides ReadOnly Property GaugeTypeName As String

@@ -50,6 +50,21 @@ Friend NotInheritable Class PeakHoldBarGauge
 		SetRedrawNeeded(False)
 	End Sub
 
+	''' <summary>
+	''' Reads the 20 fields that ToLogLine writes: the pen colour's "R,G,B" stands as three fields
+	''' (12 to 14) before the width.
+	''' </summary>
+	Public Sub New(ByVal rowstring() As String)
+		Me.New(rowstring(1), rowstring(2), rowstring(3), _
+			   New RectangleF(ParseHelpers.ParseInteger(rowstring(4)), ParseHelpers.ParseInteger(rowstring(5)), ParseHelpers.ParseInteger(rowstring(6)), ParseHelpers.ParseInteger(rowstring(7))), _
+			   CDbl(rowstring(8)), CDbl(rowstring(9)), _
+			   CType([Enum].Parse(GetType(ParseHelpers.ArrowDirection), rowstring(10)), ParseHelpers.ArrowDirection), _
+			   rowstring(11) = "Yes", _
+			   rowstring(12) & "," & rowstring(13) & "," & rowstring(14), ParseHelpers.ParseInteger(rowstring(15)), _
+			   ParseHelpers.ParseInteger(rowstring(16)), ParseHelpers.ParseInteger(rowstring(17)), _
+			   ParseHelpers.DecodeNewlines(rowstring(18)))
+	End Sub
+
 #Region "    Properties & Methods"
 	Public Overrides Function GetMinimumValue() As Double
 		Return GaugeValueStart

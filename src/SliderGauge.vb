@@ -38,6 +38,38 @@ Friend NotInheritable Class SliderGauge
     Private _direction As ParseHelpers.ArrowDirection
     Private _decimalPlaces As Integer
 
+    ''' <summary>
+    ''' Reads the 26 fields in the order ToLogLine writes them; field 25 is empty. The images come
+    ''' before the size, so the saved size stands, and the position before the offsets.
+    ''' </summary>
+    Public Sub New(ByVal rowstring() As String)
+        GaugeName = rowstring(1)
+        LogReference = rowstring(2)
+        GaugePosition = New Point(ParseHelpers.ParseInteger(rowstring(3)), ParseHelpers.ParseInteger(rowstring(4)))
+        SliderImage = rowstring(11)
+        SliderIconImage = rowstring(12)
+        GaugeSize = New Size(ParseHelpers.ParseInteger(rowstring(5)), ParseHelpers.ParseInteger(rowstring(6)))
+        MinValue = ParseHelpers.ParseInteger(rowstring(7))
+        MaxValue = ParseHelpers.ParseInteger(rowstring(8))
+        StepValue = ParseHelpers.ParseInteger(rowstring(9))
+        Direction = rowstring(10)
+        ShowLabel = rowstring(13)
+        LabelName = rowstring(14)
+        LabelPosition = New Point(ParseHelpers.ParseInteger(rowstring(15)), ParseHelpers.ParseInteger(rowstring(16)))
+        LabelFontSize = ParseHelpers.ParseInteger(rowstring(17))
+        ShowPeakOptions = rowstring(18)
+        PeakOffset = New Point(ParseHelpers.ParseInteger(rowstring(19)), ParseHelpers.ParseInteger(rowstring(20)))
+        PeakValueFontSize = ParseHelpers.ParseInteger(rowstring(21))
+        PeakValueAlignment = [Enum].Parse(GetType(StringAlignment), rowstring(22))
+        DecimalPlaces = ParseHelpers.ParseInteger(rowstring(23))
+        SetLogReference(ParseHelpers.DecodeNewlines(rowstring(24)))
+        ' Nothing else sets the text colours, so the text is drawn white as TriggerGauge draws its
+        ' value.
+        _labelFontColor = Color.White
+        _PeakValueFontColor = Color.White
+        SetRedrawNeeded(False)
+    End Sub
+
     Public Overrides ReadOnly Property GaugeTypeName As String
         Get
             Return "HTML5 Slider"
