@@ -72,7 +72,7 @@ Friend MustInherit Class ButtonGaugeBase
                 ' Resolved relative to Program.ImageFolder. A missing file clears the bitmap, and
                 ' nothing is drawn.
                 If File.Exists(Program.ImageFolder & "\" & _buttonImage) Then
-                    _buttonBitmap = New Bitmap(Program.ImageFolder & "\" & _buttonImage)
+                    _buttonBitmap = New Bitmap(Path.Combine(Program.ImageFolder, _buttonImage))
                 Else
                     _buttonBitmap = Nothing
                 End If

@@ -126,6 +126,12 @@ Friend NotInheritable Class ImageArcGauge : Inherits PointerGauge
         End Get
         Set(ByVal value As String)
             _imageFile = value
+            If System.IO.File.Exists(ImageFolder & "\" & _imageFile) Then
+                _image = New Bitmap(System.IO.Path.Combine(ImageFolder, _imageFile))
+            Else
+                _image = Nothing
+            End If
+            SetRedrawNeeded(True)
         End Set
     End Property
 
@@ -308,14 +314,6 @@ Friend MustInherit Class GaugeBase
 
 #End Region
 
-#Region " API "
-
-    Private Declare Ansi Function CreateFont Lib "gdi32" Alias "CreateFontA" (ByVal height As Integer, ByVal width As Integer, ByVal escapement As Integer, ByVal orientation As Integer, ByVal weight As Integer, ByVal italic As UInteger, ByVal underline As UInteger, ByVal strikeOut As UInteger, ByVal charSet As Integer, ByVal outputPrecision As UInteger, ByVal clipPrecision As UInteger, ByVal quality As UInteger, ByVal pitchAndFamily As UInteger, ByVal faceName As String) As IntPtr
-
-    Private Declare Ansi Function DeleteObject Lib "gdi32" (ByVal hObject As IntPtr) As Boolean
-
-#End Region
-
 #Region " Constructor "
 
     Protected Sub New()
@@ -418,15 +416,12 @@ Friend MustInherit Class GaugeBase
 #Region " Drawing helpers "
 
     Protected Shared Sub DrawText(ByRef g As Graphics, ByRef text As String, ByRef layout As RectangleF, ByVal fontHeight As Integer, ByVal textColor As Color, ByVal style As Integer, ByVal alignment As StringAlignment)
-        Dim hFont As IntPtr
         Dim format As New StringFormat()
         format.Alignment = alignment
-        ' Height is fontHeight and weight is 500, with all other options at zero and the face name
-        ' resolved.
-        hFont = CreateFont(fontHeight, 0, 0, 0, 500, 0, 0, 0, 0, 0, 0, 0, 0, StringResolver.Resolve(-858190557))
-        g.DrawString(text, Font.FromHfont(hFont), New SolidBrush(textColor), layout, format)
-        ' CreateFont returns an unmanaged GDI handle, so it is released here after drawing.
-        DeleteObject(hFont)
+        ' The resolved face, fontHeight pixels high, regular weight; released after drawing.
+        Using textFont As New Font(StringResolver.Resolve(-858190557), fontHeight, FontStyle.Regular, GraphicsUnit.Pixel)
+            g.DrawString(text, textFont, New SolidBrush(textColor), layout, format)
+        End Using
     End Sub
 
 #End Region

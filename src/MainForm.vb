@@ -420,7 +420,7 @@ Friend NotInheritable Class MainForm : Inherits System.Windows.Forms.Form
         Try
             ' These strings must match the property-grid display labels of GaugeBase properties.
             ' Renaming a display label silently turns off its branch here.
-            If (e.ChangedItem.Label = "Gauge Name:") Then
+            If (e.ChangedItem.Label = "Gauge Name") Then
                 ' The combo is rebuilt because it still holds the old name.
                 AddGaugesForCombo()
                 cboSelectGauge.SelectedItem = e.ChangedItem.Value.ToString
@@ -617,9 +617,9 @@ Friend NotInheritable Class MainForm : Inherits System.Windows.Forms.Form
             strPictureFolder = ParseHelpers.ChooseNewImageDialog.ChooseNewRelativePath(Program.AppFolder, fulloldfilepath, "Template Folder\")
             If Not (strPictureFolder Is Nothing) Then
                 If strPictureFolder.StartsWith("Template Folder\", StringComparison.OrdinalIgnoreCase) Then
-                    strPictureFolder = strPictureFolder.Substring(15)
+                    strPictureFolder = strPictureFolder.Substring("Template Folder\".Length)
                 ElseIf strPictureFolder.StartsWith("Image Folder\", StringComparison.OrdinalIgnoreCase) Then
-                    strPictureFolder = strPictureFolder.Substring(7)
+                    strPictureFolder = strPictureFolder.Substring("Image Folder\".Length)
                 Else
                     ' A chosen path outside both known folder prefixes is discarded, and the image
                     ' name stays unchanged.

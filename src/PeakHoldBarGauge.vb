@@ -309,7 +309,7 @@ Friend NotInheritable Class PeakHoldBarGauge
 			If value <> barImageFilename Then
 				barImageFilename = value
 				If System.IO.File.Exists(Program.ImageFolder & "\" & barImageFilename) Then
-					barImageBitmap = New Bitmap(Program.ImageFolder & "\" & barImageFilename)
+					barImageBitmap = New Bitmap(System.IO.Path.Combine(Program.ImageFolder, barImageFilename))
 				Else
 					barImageBitmap = Nothing
 				End If

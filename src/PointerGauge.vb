@@ -188,7 +188,7 @@ MustInherit Class PointerGauge
                 ' The file name is resolved under ImageFolder. A missing file clears the image but
                 ' keeps the name.
                 If File.Exists(ImageFolder & "\" & _capImageFile) Then
-                    _capImage = New Bitmap(ImageFolder & "\" & _capImageFile)
+                    _capImage = New Bitmap(Path.Combine(ImageFolder, _capImageFile))
                 Else
                     _capImage = Nothing
                 End If

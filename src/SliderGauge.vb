@@ -211,7 +211,7 @@ Friend NotInheritable Class SliderGauge
                 ' the gauge size to its own pixel size. A missing file falls back to 100 x 50 with
                 ' nothing drawn.
                 If File.Exists(Program.ImageFolder & "\" & _sliderImage) Then
-                    _sliderBitmap = New Bitmap(Program.ImageFolder & "\" & _sliderImage)
+                    _sliderBitmap = New Bitmap(Path.Combine(Program.ImageFolder, _sliderImage))
                     _diameter = _sliderBitmap.Width
                     _boundsDiameter = _sliderBitmap.Height
                 Else
@@ -238,7 +238,7 @@ Friend NotInheritable Class SliderGauge
                 ' A missing icon file leaves the icon undrawn, but the track and text still
                 ' render.
                 If File.Exists(Program.ImageFolder & "\" & _sliderIconImage) Then
-                    _sliderIconBitmap = New Bitmap(Program.ImageFolder & "\" & _sliderIconImage)
+                    _sliderIconBitmap = New Bitmap(Path.Combine(Program.ImageFolder, _sliderIconImage))
                 Else
                     _sliderIconBitmap = Nothing
                 End If

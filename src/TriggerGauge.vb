@@ -182,7 +182,7 @@ NotInheritable Class TriggerGauge
             If value <> _triggerImageFile Then
                 _triggerImageFile = value
                 If File.Exists(ImageFolder & "\" & _triggerImageFile) Then
-                    _triggerImage = New Bitmap(ImageFolder & "\" & _triggerImageFile)
+                    _triggerImage = New Bitmap(Path.Combine(ImageFolder, _triggerImageFile))
                     _diameter = _triggerImage.Width
                     _boundsDiameter = _triggerImage.Height
                 Else
