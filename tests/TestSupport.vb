@@ -100,7 +100,7 @@ Friend Module TestSupport
 
     Friend Function Lit(ByVal surface As Bitmap, ByVal x As Integer, ByVal y As Integer) As Boolean
         Dim c As Color = surface.GetPixel(x, y)
-        Return c.R + c.G + c.B > 0
+        Return CInt(c.R) + CInt(c.G) + CInt(c.B) > 0
     End Function
 
     Friend Function LitCount(ByVal surface As Bitmap, ByVal area As Rectangle) As Integer
