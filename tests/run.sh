@@ -6,7 +6,7 @@ dotnet build tests/App.Tests.vbproj -nologo -v q
 runner="$(find ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48 -name xunit.console.exe | head -n 1)"
 export MONO_IOMAP=all
 set +e
-xvfb-run -a mono "$runner" tests/bin/Debug/net48/App.Tests.dll -parallel none -noshadow | tee /tmp/app-tests.log
+timeout 1200 xvfb-run -a mono "$runner" tests/bin/Debug/net48/App.Tests.dll -parallel none -noshadow | tee /tmp/app-tests.log
 status=${PIPESTATUS[0]}
 set -e
 summary=$(grep -Eo 'Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+' /tmp/app-tests.log | tail -n 1)
