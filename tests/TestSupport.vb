@@ -9,9 +9,9 @@ Friend Module TestSupport
 
     Friend Const Header As String = "template header"
 
-    ''' <summary>A fresh, empty templates folder, set as the program's.</summary>
+    ''' <summary>A fresh, empty templates folder in a folder of its own, set as the program's.</summary>
     Friend Function NewTemplatesFolder() As String
-        Dim folder As String = Path.Combine(Path.GetTempPath(), "gauges-" & Guid.NewGuid().ToString("N"))
+        Dim folder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"), "gauges")
         Directory.CreateDirectory(folder)
         Program.ImageFolder = folder
         Return folder
