@@ -7,38 +7,6 @@ Imports System.Drawing.Design
 ''' </summary>
 Public Class DialogTests
 
-    ''' <summary>
-    ''' Runs choose while a timer finds the open file dialog, types fileName when one is given,
-    ''' and presses the button captioned press. It waits a second first: Mono's dialog makes its
-    ''' picture thumbnails on a thread of its own and can lock up when it closes before that ends.
-    ''' </summary>
-    Private Shared Function Answer(Of T)(ByVal press As String, ByVal fileName As String, ByVal choose As Func(Of T)) As T
-        Dim ticks As Integer = 0
-        Using clicker As New Timer()
-            clicker.Interval = 200
-            AddHandler clicker.Tick, Sub()
-                                         For Each dialog As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-                                             Dim controls() As Control = AllControls(dialog).ToArray()
-                                             Dim button As Button = controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Text = press)
-                                             If button Is Nothing OrElse Not dialog.Visible Then Continue For
-                                             ticks += 1
-                                             If ticks < 5 Then Continue For
-                                             clicker.Stop()
-                                             If fileName IsNot Nothing Then
-                                                 controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = fileName
-                                             End If
-                                             button.PerformClick()
-                                         Next
-                                     End Sub
-            clicker.Start()
-            Return choose()
-        End Using
-    End Function
-
-    Private Shared Function AllControls(ByVal parent As Control) As IEnumerable(Of Control)
-        Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) New Control() {c}.Concat(AllControls(c)))
-    End Function
-
     <Fact>
     Public Sub BackgroundChooserNamesThePictureByItsFolder()
         NewTemplatesFolder()

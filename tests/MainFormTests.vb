@@ -191,6 +191,17 @@ Public Class MainFormTests
     End Sub
 
     <Fact>
+    Public Sub SaveAsWritesTheCopyAndListsIt()
+        Dim opened As GaugeCanvas = OpenFromList(Trigger("A", 0))
+        Answer("Save", "copy.eptz", Function() CallPrivate(form, "Btn_SaveAs_Click", form, EventArgs.Empty))
+        Dim copy As String = Path.Combine(Program.ImageFolder, "copy.eptz")
+        Assert.True(System.IO.File.Exists(copy))
+        Assert.Equal(New Object() {"copy", "t"}, form.Lst_Templates.Items.Cast(Of Object)().ToArray())
+        Assert.Equal("copy", form.Lst_Templates.SelectedItem)
+        Assert.Equal(opened.Gauges(0).ToLogLine(), System.IO.File.ReadAllLines(copy).Last())
+    End Sub
+
+    <Fact>
     Public Sub ClosePromptsOnlyAfterUnsavedEdits()
         Dim opened As GaugeCanvas = OpenFromList(Trigger("A", 0))
         Assert.False(opened.HasPendingChanges())
