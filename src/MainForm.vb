@@ -333,7 +333,7 @@ Friend NotInheritable Class MainForm : Inherits System.Windows.Forms.Form
             ' The index is -1 when the selected name was removed from the list, for example after
             ' a delete seen by the watcher. In that case no new canvas is loaded.
             If Lst_Templates.SelectedIndex <> -1 Then
-                Program.SelectedFile = CStr(Program.ImageFolder & "\" & Lst_Templates.SelectedItem & ".eptz")
+                Program.SelectedFile = Path.Combine(Program.ImageFolder, Lst_Templates.SelectedItem & ".eptz")
                 If System.IO.File.Exists(Program.SelectedFile) Then
                     TextBox1.Visible = False
                     SelectedPolyBackground = New GaugeCanvas(Program.SelectedFile)

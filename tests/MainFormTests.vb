@@ -70,7 +70,7 @@ Public Class MainFormTests
     Public Sub PickingATemplateOpensItOnTheCanvas()
         Dim opened As GaugeCanvas = OpenFromList(Trigger("A", 0), DefaultLine(2))
         Assert.NotNull(opened)
-        Assert.Equal(Path.Combine(Program.ImageFolder, "t.eptz"), opened.GetFilePath().Replace("\", Path.DirectorySeparatorChar))
+        Assert.Equal(Path.Combine(Program.ImageFolder, "t.eptz"), opened.GetFilePath())
         Assert.Contains(opened, form.SplitContainer3.Panel1.Controls.Cast(Of Control)())
         Assert.False(form.TextBox1.Visible)
         Assert.Equal(New Object() {"A", "Needle"}, form.cboSelectGauge.Items.Cast(Of Object)().ToArray())
@@ -188,6 +188,16 @@ Public Class MainFormTests
         Assert.Equal(New Object() {"renamed"}, form.Lst_Templates.Items.Cast(Of Object)().ToArray())
         CallPrivate(form, "OnBackgroundFileSystemWatcherEvent", Nothing, New FileSystemEventArgs(WatcherChangeTypes.Deleted, folder, "renamed.eptz"))
         Assert.Empty(form.Lst_Templates.Items)
+    End Sub
+
+    <Fact>
+    Public Sub OutsideChangeOfTheOpenTemplateReloadsItOnYes()
+        Dim opened As GaugeCanvas = OpenFromList(Trigger("A", 0))
+        WriteTemplate("t", Trigger("A", 100))
+        ' The event as the templates-folder watcher reports it.
+        Answer("Yes", Nothing, Function() CallPrivate(form, "OnBackgroundFileSystemWatcherEvent", Nothing, New FileSystemEventArgs(WatcherChangeTypes.Changed, Program.ImageFolder, "t.eptz")))
+        Assert.NotSame(opened, Canvas)
+        Assert.Equal(Build(Trigger("A", 100)).ToLogLine(), Canvas.Gauges(0).ToLogLine())
     End Sub
 
     <Fact>
