@@ -100,6 +100,7 @@ NotInheritable Class ButtonGauge
             ' The bitmap is drawn at its own size, shifted from the click area by the label
             ' offsets; the click area size does not scale it.
             painter.DrawImage(_buttonBitmap, rectangle, 0, 0, _buttonBitmap.Width, _buttonBitmap.Height, GraphicsUnit.Pixel, m_ialpha)
+            m_ialpha.Dispose()
         End If
     End Sub
 

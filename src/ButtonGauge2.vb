@@ -95,6 +95,7 @@ Friend NotInheritable Class ButtonGauge2
             ' scaled to the area.
             Dim destRect As Rectangle = New Rectangle(CInt(_clickRect.X + _labelOffsetX), CInt(_clickRect.Y + _labelOffsetY), _buttonBitmap.Width, _buttonBitmap.Height)
             g.DrawImage(_buttonBitmap, destRect, 0, 0, _buttonBitmap.Width, _buttonBitmap.Height, GraphicsUnit.Pixel, attr)
+            attr.Dispose()
         End If
     End Sub
 #End Region

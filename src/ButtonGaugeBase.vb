@@ -71,6 +71,7 @@ Friend MustInherit Class ButtonGaugeBase
 
                 ' Resolved relative to Program.ImageFolder. A missing file clears the bitmap, and
                 ' nothing is drawn.
+                _buttonBitmap?.Dispose()
                 If File.Exists(Program.ImageFolder & "\" & _buttonImage) Then
                     _buttonBitmap = New Bitmap(Path.Combine(Program.ImageFolder, _buttonImage))
                 Else

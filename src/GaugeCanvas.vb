@@ -29,6 +29,8 @@ Friend NotInheritable Class GaugeCanvas
     ''' the gauge with _isLocked.
     ''' </summary>
     Private _copiedgauge As TextLayoutOptions
+    ''' <summary>Set with every gauge's flag by SetAllModified, so it holds when no gauge is left.</summary>
+    Private _allModified As Boolean
 
     Public Sub New(ByVal filename As String)
         Name = StringResolver.Resolve(-858190424)
@@ -102,6 +104,8 @@ Friend NotInheritable Class GaugeCanvas
                 _vehicle &= line & Environment.NewLine
             End If
         Next
+        ' Loading the picture is not a change of the file.
+        _allModified = False
 
     End Sub
 
@@ -117,22 +121,22 @@ Friend NotInheritable Class GaugeCanvas
         _stringrep = filestring
         Dim imagefile As String = ResolveImagePath()
         If Not String.IsNullOrEmpty(imagefile) Then
-            ' The old bitmap must be released before the copy below, because it may be holding the
-            ' same temp file open and File.Copy would then fail to overwrite it.
             _background?.Dispose()
             Dim temppathfile As String = System.IO.Path.GetTempPath & StringResolver.Resolve(-858190544)
 
-            ' The bitmap is loaded from a temp copy because a Bitmap built from a file keeps that
-            ' file locked, and the original image should stay free.
+            ' The bitmap is loaded from a temp copy, read into memory, because a Bitmap built from
+            ' a file keeps that file locked. So the original image stays free, and so does the
+            ' temp file, which every canvas copies its picture to.
             System.IO.File.Copy(imagefile, temppathfile, True)
 
-            _background = New Bitmap(temppathfile)
+            _background = New Bitmap(New System.IO.MemoryStream(System.IO.File.ReadAllBytes(temppathfile)))
             ' The control takes the image's pixel size, so gauge coordinates are image
             ' coordinates.
             ClientSize = New Size(_background.Width, _background.Height)
             Size = New Size(_background.Width, _background.Height)
         Else
             _stringrep = String.Empty
+            _background?.Dispose()
             _background = Nothing
         End If
         ' Changing the picture counts as an unsaved change for HasPendingChanges.
@@ -256,11 +260,14 @@ Friend NotInheritable Class GaugeCanvas
         For Each gauge As GaugeBase In Gauges
             Dim rect = New Rectangle(gauge._originX, gauge._originY, gauge._diameter, gauge._boundsDiameter)
             If gauge._isEnabled Then
-                G.DrawRectangle(New Pen(Color.YellowGreen, 2), rect)
+                Using pen As New Pen(Color.YellowGreen, 2)
+                    G.DrawRectangle(pen, rect)
+                End Using
             ElseIf gauge._isSelected Then
-                Dim pen As New Pen(Color.YellowGreen, 2)
-                pen.DashStyle = Drawing2D.DashStyle.Dash
-                G.DrawRectangle(pen, rect)
+                Using pen As New Pen(Color.YellowGreen, 2)
+                    pen.DashStyle = Drawing2D.DashStyle.Dash
+                    G.DrawRectangle(pen, rect)
+                End Using
             Else
                 Continue For
             End If
@@ -271,7 +278,9 @@ Friend NotInheritable Class GaugeCanvas
         For Each gauge As GaugeBase In Gauges
             Dim rect = New Rectangle(gauge._originX, gauge._originY, gauge._diameter, gauge._boundsDiameter)
             If gauge._isLocked Then
-                G.DrawRectangle(New Pen(Color.Red, 2), rect)
+                Using pen As New Pen(Color.Red, 2)
+                    G.DrawRectangle(pen, rect)
+                End Using
             End If
         Next
 
@@ -483,9 +492,8 @@ Friend NotInheritable Class GaugeCanvas
                 If gauge._isLocked = False Then
                     gauge._isLocked = True
                     For Each othergauge As GaugeBase In Gauges
-                        ' Other gauges are matched by GaugeName, which relies on the names kept
-                        ' unique by GenerateGaugeName.
-                        If gauge.GaugeName <> othergauge.GaugeName And othergauge._isLocked = True Then
+                        ' Every other gauge is unlocked, even one that shares this gauge's name.
+                        If othergauge IsNot gauge And othergauge._isLocked = True Then
                             othergauge._isLocked = False
                             RaiseEvent GaugeDeselected(othergauge)
                         End If
@@ -581,8 +589,8 @@ Friend NotInheritable Class GaugeCanvas
                 RaiseEvent GaugeDeselected(Gauges.Item(index))
                 RaiseEvent GaugeRemoved(Gauges.Item(index))
                 Gauges.RemoveAt(index)
-                ' The removed gauge can no longer carry a flag, so all remaining gauges are
-                ' flagged to keep the deletion visible to HasPendingChanges.
+                ' The removed gauge can no longer carry a flag, so the remaining gauges and the
+                ' canvas are flagged to keep the deletion visible to HasPendingChanges.
                 SetAllModified(True)
                 Invalidate()
                 Return True
@@ -732,12 +740,14 @@ Friend NotInheritable Class GaugeCanvas
     ''' and deletions set it.
     ''' </summary>
     Friend Function HasPendingChanges() As Boolean
+        If _allModified Then Return True
         For Each gauge As GaugeBase In Gauges
             If gauge.IsRedrawNeeded() Then Return True
         Next
         Return False
     End Function
     Friend Sub SetAllModified(ByVal parameter As Boolean)
+        _allModified = parameter
         For Each gauge As GaugeBase In Gauges
             gauge.SetRedrawNeeded(parameter)
         Next

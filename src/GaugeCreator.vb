@@ -42,7 +42,7 @@ Friend NotInheritable Class ImageArcGauge : Inherits PointerGauge
         Else
             Me._pen = ParseHelpers.ParsePen(imagePath)
         End If
-        If Me._innerRadius > Me._radius Then
+        If radiusInner > Me._radius Then
             Throw New Exception(StringResolver.Resolve(-858191442))
         End If
         Me._innerRadius = radiusInner
@@ -126,6 +126,7 @@ Friend NotInheritable Class ImageArcGauge : Inherits PointerGauge
         End Get
         Set(ByVal value As String)
             _imageFile = value
+            _image?.Dispose()
             If System.IO.File.Exists(ImageFolder & "\" & _imageFile) Then
                 _image = New Bitmap(System.IO.Path.Combine(ImageFolder, _imageFile))
             Else
@@ -192,9 +193,12 @@ Friend NotInheritable Class ImageArcGauge : Inherits PointerGauge
         Else
             value = _currentValue
         End If
-        ' Values above _valueEnd are capped so the sweep never goes past _rotateDegrees.
+        ' Values outside the range are capped so the sweep stays within 0 and _rotateDegrees.
         If value > _valueEnd Then
             value = _valueEnd
+        End If
+        If value < _valueStart Then
+            value = _valueStart
         End If
         ' With start 0, end 100, value 25 and rotation 270, fraction is 0.25 and the sweep is 67.5
         ' degrees. Anticlockwise turns this into 0.75, a sweep of 202.5 degrees.
@@ -243,6 +247,7 @@ Friend NotInheritable Class ImageArcGauge : Inherits PointerGauge
             ' The cap is centred on the gauge centre at its own pixel size.
             Dim capRect As New Rectangle(CInt(_centerX - _capImage.Width / 2), CInt(_centerY - _capImage.Height / 2), _capImage.Width, _capImage.Height)
             g.DrawImage(_capImage, capRect, 0, 0, _capImage.Width, _capImage.Height, GraphicsUnit.Pixel, attributes)
+            attributes.Dispose()
         End If
     End Sub
 
@@ -416,11 +421,13 @@ Friend MustInherit Class GaugeBase
 #Region " Drawing helpers "
 
     Protected Shared Sub DrawText(ByRef g As Graphics, ByRef text As String, ByRef layout As RectangleF, ByVal fontHeight As Integer, ByVal textColor As Color, ByVal style As Integer, ByVal alignment As StringAlignment)
-        Dim format As New StringFormat()
-        format.Alignment = alignment
-        ' The resolved face, fontHeight pixels high, regular weight; released after drawing.
-        Using textFont As New Font(StringResolver.Resolve(-858190557), fontHeight, FontStyle.Regular, GraphicsUnit.Pixel)
-            g.DrawString(text, textFont, New SolidBrush(textColor), layout, format)
+        Using format As New StringFormat()
+            format.Alignment = alignment
+            ' The resolved face, fontHeight pixels high, regular weight; released after drawing
+            ' with the brush and the format.
+            Using textFont As New Font(StringResolver.Resolve(-858190557), fontHeight, FontStyle.Regular, GraphicsUnit.Pixel), textBrush As New SolidBrush(textColor)
+                g.DrawString(text, textFont, textBrush, layout, format)
+            End Using
         End Using
     End Sub
 

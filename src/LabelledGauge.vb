@@ -302,6 +302,8 @@ Friend Class LabelledGauge
             Return _decimalPlaces
         End Get
         Set(ByVal value As Integer)
+            ' A negative count is taken as zero, because Math.Round throws for it.
+            If value < 0 Then value = 0
             If _decimalPlaces <> value Then
                 _decimalPlaces = value
                 SetRedrawNeeded(True)
@@ -436,8 +438,8 @@ Friend Class LabelledGauge
         ' A font size of zero or less hides the live value. The caption, units and peak are still
         ' drawn.
         If _valueFontSize > 0 Then
-            ' DecimalPlaces must be zero or more, because Math.Round throws for a negative digit
-            ' count. The peak reading uses the same setting.
+            ' DecimalPlaces is zero or more, as its setter keeps it. The peak reading uses the same
+            ' setting.
             If DecimalPlaces = 0 Then
                 ' TextAlignment is applied only to the value and not to the caption or units,
                 ' which are always drawn Near.

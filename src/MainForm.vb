@@ -35,6 +35,7 @@ Friend NotInheritable Class MainForm : Inherits System.Windows.Forms.Form
         If (Not System.IO.Directory.Exists(Program.ImageFolder)) Then
             MsgBox(Program.ImageFolder & " directory does not exist.  Please turn the template engine on to create this directory.")
             Application.Exit()
+            Return
         End If
         ' Restores the sizes that FormClosing stores.
         Me.Size = SettingsHolder.GetSettings().FormSize
@@ -329,6 +330,7 @@ Friend NotInheritable Class MainForm : Inherits System.Windows.Forms.Form
             NotesTextBox.Text = String.Empty
             If (Not SelectedPolyBackground Is Nothing) Then
                 SelectedPolyBackground.Dispose()
+                SelectedPolyBackground = Nothing
             End If
             ' The index is -1 when the selected name was removed from the list, for example after
             ' a delete seen by the watcher. In that case no new canvas is loaded.
@@ -430,8 +432,8 @@ Friend NotInheritable Class MainForm : Inherits System.Windows.Forms.Form
                 End If
                 SetOtherComboBox()
             ElseIf (e.ChangedItem.Label = "Peak Value") Or (e.ChangedItem.Label = "Test Peak Value") Then
-                If SelectedGauge._currentValue > SelectedGauge.GetMaximumValue() Then
-                    SelectedGauge._currentValue = SelectedGauge.GetMaximumValue()
+                If SelectedGauge._secondaryValue > SelectedGauge.GetMaximumValue() Then
+                    SelectedGauge._secondaryValue = SelectedGauge.GetMaximumValue()
                 End If
                 SetOtherComboBox()
             End If

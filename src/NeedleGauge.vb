@@ -126,12 +126,14 @@ Friend NotInheritable Class NeedleGauge
             plValue = _currentValue
         End If
 
-        ' Only the upper end is clamped.
+        ' Both ends are clamped, so the needle stays within the sweep.
         If plValue > _valueEnd Then plValue = _valueEnd
+        If plValue < _valueStart Then plValue = _valueStart
 
-        ' Anticlockwise measures from _valueEnd back toward the start.
+        ' Anticlockwise mirrors the value within the range, measuring from _valueEnd back toward
+        ' the start.
         If _anticlockwise Then
-            plValue = _valueEnd - plValue
+            plValue = _valueStart + _valueEnd - plValue
         End If
 
         Dim lratio As Double
@@ -177,6 +179,7 @@ Friend NotInheritable Class NeedleGauge
             Dim destRect As Rectangle = New Rectangle(CInt(_centerX - (_capImage.Width / 2)), CInt(_centerY - (_capImage.Height / 2)), _capImage.Width, _capImage.Height)
 
             g.DrawImage(_capImage, destRect, 0, 0, _capImage.Width, _capImage.Height, GraphicsUnit.Pixel, attr)
+            attr.Dispose()
 
         End If
 

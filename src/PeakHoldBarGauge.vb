@@ -147,6 +147,10 @@ Friend NotInheritable Class PeakHoldBarGauge
 			Return valueStart
 		End Get
 		Set(ByVal value As Double)
+			' The constructor's rule holds here too: the start stays below the end.
+			If value >= valueEnd Then
+				Throw New Exception("_valStart >= _valEnd")
+			End If
 			If valueStart <> value Then
 				valueStart = value
 				SetRedrawNeeded(True)
@@ -164,6 +168,9 @@ Friend NotInheritable Class PeakHoldBarGauge
 			Return valueEnd
 		End Get
 		Set(ByVal value As Double)
+			If value <= valueStart Then
+				Throw New Exception("_valStart >= _valEnd")
+			End If
 			If valueEnd <> value Then
 				valueEnd = value
 				SetRedrawNeeded(True)
@@ -215,6 +222,7 @@ Friend NotInheritable Class PeakHoldBarGauge
 		End Get
 		Set(ByVal value As Color)
 			barPen.Color = value
+			SetRedrawNeeded(True)
 		End Set
 	End Property
 
@@ -230,6 +238,7 @@ Friend NotInheritable Class PeakHoldBarGauge
 		End Get
 		Set(ByVal value As Integer)
 			barPen.Width = value
+			SetRedrawNeeded(True)
 		End Set
 	End Property
 
@@ -308,6 +317,7 @@ Friend NotInheritable Class PeakHoldBarGauge
 		Set(ByVal value As String)
 			If value <> barImageFilename Then
 				barImageFilename = value
+				barImageBitmap?.Dispose()
 				If System.IO.File.Exists(Program.ImageFolder & "\" & barImageFilename) Then
 					barImageBitmap = New Bitmap(System.IO.Path.Combine(Program.ImageFolder, barImageFilename))
 				Else
@@ -349,10 +359,13 @@ Friend NotInheritable Class PeakHoldBarGauge
 
 	Friend Overrides Sub DrawGauge(ByRef g As Graphics)
 		Dim peakFraction As Double
-		' Only the upper end is clamped. A value below valueStart gives a negative fraction.
+		' Both ends are clamped, so the fraction stays within 0 and 1.
 		Dim value As Double = _currentValue
 		If value > valueEnd Then
 			value = valueEnd
+		End If
+		If value < valueStart Then
+			value = valueStart
 		End If
 		If barImageBitmap IsNot Nothing Then
 			Dim attributes As Imaging.ImageAttributes
@@ -372,41 +385,44 @@ Friend NotInheritable Class PeakHoldBarGauge
 			Select Case showDirectionBar
 				Case ParseHelpers.ArrowDirection.Up
 					If pixelStepSize > 1 Then
-						fraction = barImageBitmap.Height * fraction Mod (CDbl(barImageBitmap.Height) / CDbl(pixelStepSize))
+						' The filled height is cut down to a whole number of steps, then taken back
+						' to a fraction of the image height.
+						fraction = (barImageBitmap.Height * fraction - barImageBitmap.Height * fraction Mod (CDbl(barImageBitmap.Height) / CDbl(pixelStepSize))) / barImageBitmap.Height
 					End If
-					g.Clip = New Region(New Rectangle(CInt(rectBar.X), CInt(rectBar.Y + barImageBitmap.Height * (1.0 - fraction)), barImageBitmap.Width, CInt(barImageBitmap.Height * fraction)))
+					g.SetClip(New Rectangle(CInt(rectBar.X), CInt(rectBar.Y + barImageBitmap.Height * (1.0 - fraction)), barImageBitmap.Width, CInt(barImageBitmap.Height * fraction)))
 					g.DrawImage(barImageBitmap, New Rectangle(CInt(rectBar.X), CInt(rectBar.Y), barImageBitmap.Width, barImageBitmap.Height), 0, 0, barImageBitmap.Width, barImageBitmap.Height, GraphicsUnit.Pixel, attributes)
 					' Reset the clip to the fixed 480x272 area, so the peak line and later gauges
 					' are not confined to the bar's fill.
-					g.Clip = New Region(New Rectangle(0, 0, 480, 272))
+					g.SetClip(New Rectangle(0, 0, 480, 272))
 					' A peak value of zero or less draws no line.
 					If peakHoldShowLine AndAlso _secondaryValue > 0 Then
 						g.DrawLine(barPen, New PointF(rectBar.X, CSng(rectBar.Y + barImageBitmap.Height * (1.0 - peakFraction))), New PointF(rectBar.X + barImageBitmap.Width, CSng(rectBar.Y + barImageBitmap.Height * (1.0 - peakFraction))))
 					End If
 				Case ParseHelpers.ArrowDirection.Down
 					' Down fills from the top edge, so the clip grows from rectBar.Y.
-					g.Clip = New Region(New Rectangle(CInt(rectBar.X), CInt(rectBar.Y), barImageBitmap.Width, CInt(barImageBitmap.Height * fraction)))
+					g.SetClip(New Rectangle(CInt(rectBar.X), CInt(rectBar.Y), barImageBitmap.Width, CInt(barImageBitmap.Height * fraction)))
 					g.DrawImage(barImageBitmap, New Rectangle(CInt(rectBar.X), CInt(rectBar.Y), barImageBitmap.Width, barImageBitmap.Height), 0, 0, barImageBitmap.Width, barImageBitmap.Height, GraphicsUnit.Pixel, attributes)
-					g.Clip = New Region(New Rectangle(0, 0, 480, 272))
+					g.SetClip(New Rectangle(0, 0, 480, 272))
 					If peakHoldShowLine AndAlso _secondaryValue > 0 Then
 						g.DrawLine(barPen, New PointF(rectBar.X, CSng(rectBar.Y + barImageBitmap.Height * peakFraction)), New PointF(rectBar.X + barImageBitmap.Width, CSng(rectBar.Y + barImageBitmap.Height * peakFraction)))
 					End If
 				Case ParseHelpers.ArrowDirection.Left
 					' Left fills from the right edge, so the clip starts at Width*(1-fraction).
-					g.Clip = New Region(New Rectangle(CInt(rectBar.X + barImageBitmap.Width * (1.0 - fraction)), CInt(rectBar.Y), CInt(barImageBitmap.Width * fraction), barImageBitmap.Height))
+					g.SetClip(New Rectangle(CInt(rectBar.X + barImageBitmap.Width * (1.0 - fraction)), CInt(rectBar.Y), CInt(barImageBitmap.Width * fraction), barImageBitmap.Height))
 					g.DrawImage(barImageBitmap, New Rectangle(CInt(rectBar.X), CInt(rectBar.Y), barImageBitmap.Width, barImageBitmap.Height), 0, 0, barImageBitmap.Width, barImageBitmap.Height, GraphicsUnit.Pixel, attributes)
-					g.Clip = New Region(New Rectangle(0, 0, 480, 272))
+					g.SetClip(New Rectangle(0, 0, 480, 272))
 					If peakHoldShowLine AndAlso _secondaryValue > 0 Then
 						g.DrawLine(barPen, New PointF(CSng(rectBar.X + barImageBitmap.Width * (1.0 - peakFraction)), rectBar.Y), New PointF(CSng(rectBar.X + barImageBitmap.Width * (1.0 - peakFraction)), rectBar.Y + barImageBitmap.Height))
 					End If
 				Case ParseHelpers.ArrowDirection.Right
-					g.Clip = New Region(New Rectangle(CInt(rectBar.X), CInt(rectBar.Y), CInt(barImageBitmap.Width * fraction), barImageBitmap.Height))
+					g.SetClip(New Rectangle(CInt(rectBar.X), CInt(rectBar.Y), CInt(barImageBitmap.Width * fraction), barImageBitmap.Height))
 					g.DrawImage(barImageBitmap, New Rectangle(CInt(rectBar.X), CInt(rectBar.Y), barImageBitmap.Width, barImageBitmap.Height), 0, 0, barImageBitmap.Width, barImageBitmap.Height, GraphicsUnit.Pixel, attributes)
-					g.Clip = New Region(New Rectangle(0, 0, 480, 272))
+					g.SetClip(New Rectangle(0, 0, 480, 272))
 					If peakHoldShowLine AndAlso _secondaryValue > 0 Then
 						g.DrawLine(barPen, New PointF(CSng(rectBar.X + barImageBitmap.Width * peakFraction), rectBar.Y), New PointF(CSng(rectBar.X + barImageBitmap.Width * peakFraction), rectBar.Y + barImageBitmap.Height))
 					End If
 			End Select
+			attributes.Dispose()
 		End If
 	End Sub
 

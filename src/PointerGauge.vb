@@ -187,6 +187,7 @@ MustInherit Class PointerGauge
                 _capImageFile = value
                 ' The file name is resolved under ImageFolder. A missing file clears the image but
                 ' keeps the name.
+                _capImage?.Dispose()
                 If File.Exists(ImageFolder & "\" & _capImageFile) Then
                     _capImage = New Bitmap(Path.Combine(ImageFolder, _capImageFile))
                 Else

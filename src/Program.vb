@@ -5,10 +5,10 @@ Module Program
     Public SelectedFile As String
     Public CurrentGauge As GaugeCollection
     ''' <summary>
-    ''' Appending a backslash and then collapsing doubles leaves exactly one trailing separator
-    ''' whether or not StartupPath already ends in one.
+    ''' A backslash is appended only where StartupPath lacks one, so there is exactly one trailing
+    ''' separator, and a share path keeps its leading double backslash.
     ''' </summary>
-    Public AppFolder As String = (Application.StartupPath & "\").Replace("\\", "\")
+    Public AppFolder As String = If(Application.StartupPath.EndsWith("\"), Application.StartupPath, Application.StartupPath & "\")
     Public ImageFolder As String = System.IO.Path.Combine(AppFolder, "gauges")
     Friend MainForm As New MainForm
 
@@ -31,7 +31,7 @@ Module Program
 
     Friend Sub OnUnhandledException(ByVal sender As Object, ByVal args As UnhandledExceptionEventArgs)
 
-        MsgBox(args.ToString)
+        MsgBox(args.ExceptionObject.ToString)
 
     End Sub
 

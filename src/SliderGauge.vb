@@ -210,6 +210,7 @@ Friend NotInheritable Class SliderGauge
                 ' Images are resolved relative to Program.ImageFolder. A loaded track image sets
                 ' the gauge size to its own pixel size. A missing file falls back to 100 x 50 with
                 ' nothing drawn.
+                _sliderBitmap?.Dispose()
                 If File.Exists(Program.ImageFolder & "\" & _sliderImage) Then
                     _sliderBitmap = New Bitmap(Path.Combine(Program.ImageFolder, _sliderImage))
                     _diameter = _sliderBitmap.Width
@@ -237,6 +238,7 @@ Friend NotInheritable Class SliderGauge
 
                 ' A missing icon file leaves the icon undrawn, but the track and text still
                 ' render.
+                _sliderIconBitmap?.Dispose()
                 If File.Exists(Program.ImageFolder & "\" & _sliderIconImage) Then
                     _sliderIconBitmap = New Bitmap(Path.Combine(Program.ImageFolder, _sliderIconImage))
                 Else
@@ -330,6 +332,8 @@ Friend NotInheritable Class SliderGauge
             Return _decimalPlaces
         End Get
         Set(ByVal Value As Integer)
+            ' A negative count is taken as zero, because Math.Round throws for it.
+            If Value < 0 Then Value = 0
             If _decimalPlaces <> Value Then
                 _decimalPlaces = Value
                 SetRedrawNeeded(True)
@@ -486,6 +490,7 @@ Friend NotInheritable Class SliderGauge
             ' The source rectangle uses the gauge size, so the image is drawn 1:1 only while the
             ' size matches the bitmap, as set when the image loads.
             g.DrawImage(_sliderBitmap, destRect, 0, 0, _diameter, _boundsDiameter, GraphicsUnit.Pixel, attr)
+            attr.Dispose()
         End If
 
         If _sliderIconBitmap IsNot Nothing Then
@@ -524,6 +529,7 @@ Friend NotInheritable Class SliderGauge
             Dim destRect As Rectangle = New Rectangle(iconX, iconY, _sliderIconBitmap.Width, _sliderIconBitmap.Height)
 
             g.DrawImage(_sliderIconBitmap, destRect, 0, 0, _sliderIconBitmap.Width, _sliderIconBitmap.Height, GraphicsUnit.Pixel, attr)
+            attr.Dispose()
 
         End If
 
@@ -540,7 +546,7 @@ Friend NotInheritable Class SliderGauge
             ElseIf DecimalPlaces = 2 Then
                 DrawText(g, Math.Round(_secondaryValue, DecimalPlaces).ToString("0.00"), _PeakMainHTMLPosition, _peakValueFontSize, _PeakValueFontColor, 600, _peakValueAlignment)
             Else
-                DrawText(g, Math.Round(_secondaryValue, DecimalPlaces).ToString("0.000" & DecimalPlaces.ToString()), _PeakMainHTMLPosition, _peakValueFontSize, _PeakValueFontColor, 600, _peakValueAlignment)
+                DrawText(g, Math.Round(_secondaryValue, DecimalPlaces).ToString("F" & DecimalPlaces.ToString()), _PeakMainHTMLPosition, _peakValueFontSize, _PeakValueFontColor, 600, _peakValueAlignment)
             End If
         End If
 

@@ -181,6 +181,7 @@ NotInheritable Class TriggerGauge
         Set(ByVal value As String)
             If value <> _triggerImageFile Then
                 _triggerImageFile = value
+                _triggerImage?.Dispose()
                 If File.Exists(ImageFolder & "\" & _triggerImageFile) Then
                     _triggerImage = New Bitmap(Path.Combine(ImageFolder, _triggerImageFile))
                     _diameter = _triggerImage.Width
@@ -226,6 +227,7 @@ NotInheritable Class TriggerGauge
 
                 rectangle = New Rectangle(_imageX, _imageY, _triggerImage.Width, _triggerImage.Height)
                 painter.DrawImage(_triggerImage, rectangle, 0, 0, _triggerImage.Width, _triggerImage.Height, GraphicsUnit.Pixel, m_ialpha)
+                m_ialpha.Dispose()
             End If
             If _showValue Then
                 ' The value is rounded to a whole number and centred in a 60 by 60 box at the

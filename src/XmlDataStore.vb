@@ -16,7 +16,9 @@ NotInheritable Class XmlDataStore
     End Sub
 
     Public Sub Save()
-        ' Requires an earlier write or a successful load; until then _dataSet is Nothing.
+        ' Until an earlier write or a successful load, _dataSet is Nothing and there is nothing to
+        ' save.
+        If _dataSet Is Nothing Then Return
         _dataSet.WriteXml(_fileName)
     End Sub
 
@@ -35,8 +37,9 @@ NotInheritable Class XmlDataStore
         End If
         Dim newTable, table As DataTable
         Dim found As Boolean
-        ' The first write, if no file has been read, starts an empty set. It then holds only
-        ' tables written since.
+        ' The first write reads the file's tables, if it has not been read; with no file it starts
+        ' an empty set.
+        If _dataSet Is Nothing Then LoadTable(tableName)
         If _dataSet Is Nothing Then
             _dataSet = New DataSet
             newTable = CreateTable(tableName, key, value)

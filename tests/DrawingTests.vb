@@ -5,6 +5,13 @@ Public Class DrawingTests
         Return LitCount(surface, New Rectangle(x - 2, y - 2, 5, 5)) > 0
     End Function
 
+    Private Shared Function RightEdge(ByVal surface As Bitmap) As Integer
+        For x As Integer = surface.Width - 1 To 0 Step -1
+            If LitCount(surface, New Rectangle(x, 0, 1, surface.Height)) > 0 Then Return x
+        Next
+        Return -1
+    End Function
+
     Private Shared Function DrawAt(ByVal gauge As GaugeBase, ByVal value As Double) As Bitmap
         gauge._currentValue = value
         Return Draw(gauge)
@@ -13,10 +20,12 @@ Public Class DrawingTests
     <Fact>
     Public Sub LabelledGaugeDrawsItsValueAsText()
         NewTemplatesFolder()
-        Dim label As GaugeBase = Build(DefaultLine(4))
+        Dim label As LabelledGauge = Build(DefaultLine(4))
         Dim surface As Bitmap = DrawAt(label, 88)
         Assert.True(LitCount(surface, New Rectangle(200, 100, 80, 40)) > 20)
         Assert.Equal(0, LitCount(surface, New Rectangle(0, 0, 200, 100)))
+        label.DecimalPlaces = -1
+        Assert.True(LitCount(DrawAt(label, 88), New Rectangle(200, 100, 80, 40)) > 20)
     End Sub
 
     <Fact>
@@ -31,6 +40,11 @@ Public Class DrawingTests
         Assert.False(Near(DrawAt(needle, 50), 240 - 49, 136 + 49))
         ' Values past the end stop at the end.
         Assert.True(Near(DrawAt(needle, 500), 240 + 49, 136 + 49))
+        ' Anticlockwise (a yes/no field the string store hides) mirrors the value in its range.
+        Dim mirrored As NeedleGauge = Build(LineWith(2, 8, "100", 9, "200"))
+        GetType(PointerGauge).GetField("_anticlockwise", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(mirrored, True)
+        Assert.True(Near(DrawAt(mirrored, 100), 240 + 49, 136 + 49))
+        Assert.True(Near(DrawAt(mirrored, 150), 240, 136 - 70))
     End Sub
 
     <Fact>
@@ -44,6 +58,8 @@ Public Class DrawingTests
         Assert.False(Lit(half, 330, 136))
         Assert.False(Lit(half, 240, 136))
         Assert.True(Lit(DrawAt(arc, 100), 330, 136))
+        ' Values below the start stop at the start.
+        Assert.Equal(0, LitCount(DrawAt(arc, -50), New Rectangle(230, 216, 20, 20)))
 
         WritePicture("fill.png", 200, 200, Color.Blue)
         arc.ImageFile = "fill.png"
@@ -63,6 +79,12 @@ Public Class DrawingTests
         Assert.Equal(Color.Blue.ToArgb(), up.GetPixel(410, 200).ToArgb())
         Assert.False(Lit(up, 410, 100))
         Assert.Equal(Color.Red.ToArgb(), up.GetPixel(410, 80).ToArgb())
+        ' With a pixel step the fill is cut down to whole steps: 105 pixels show as 100.
+        bar.PixelStep = 10
+        Dim stepped As Bitmap = DrawAt(bar, 52.5)
+        Assert.Equal(Color.Blue.ToArgb(), stepped.GetPixel(410, 145).ToArgb())
+        Assert.False(Lit(stepped, 410, 137))
+        bar.PixelStep = 1
         bar.ShowDirection = "Down"
         Dim down As Bitmap = DrawAt(bar, 50)
         Assert.Equal(Color.Blue.ToArgb(), down.GetPixel(410, 60).ToArgb())
@@ -82,6 +104,13 @@ Public Class DrawingTests
         Assert.True(LitCount(right, New Rectangle(140, 180, 100, 20)) > 10)
         slider.Direction = "Left"
         Assert.Equal(Color.Lime.ToArgb(), DrawAt(slider, 25).GetPixel(140 + 135 + 10, 210).ToArgb())
+        ' The peak reading with three decimals is one digit wider than with two.
+        Dim peak As SliderGauge = Build(LineWith(6, 18, "Current Value"))
+        peak._secondaryValue = 1.5
+        peak.DecimalPlaces = 2
+        Dim twoPlaces As Integer = RightEdge(Draw(peak))
+        peak.DecimalPlaces = 3
+        Assert.InRange(RightEdge(Draw(peak)) - twoPlaces, 4, 11)
     End Sub
 
     <Fact>

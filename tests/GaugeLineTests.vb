@@ -132,13 +132,20 @@ Public Class GaugeLineTests
     End Sub
 
     <Fact>
-    Public Sub RangeRulesRejectBadLines()
+    Public Sub RangeRulesRejectBadLinesAndEdits()
         NewTemplatesFolder()
         Assert.ThrowsAny(Of Exception)(Function() Build(LineWith(2, 8, "100", 9, "0")))
         Assert.ThrowsAny(Of Exception)(Function() Build(LineWith(2, 6, "-360")))
         Assert.ThrowsAny(Of Exception)(Function() Build(LineWith(3, 8, "361")))
         Assert.ThrowsAny(Of Exception)(Function() Build(LineWith(7, 8, "5", 9, "5")))
         Assert.ThrowsAny(Of Exception)(Function() Build(LineWith(8, 3, "left")))
+        ' An arc's inner radius may not pass its outer radius of 100.
+        Assert.ThrowsAny(Of Exception)(Function() Build(LineWith(3, 6, "120")))
+        ' A bar's start stays below its end when either is edited.
+        Dim bar As PeakHoldBarGauge = Build(DefaultLine(7))
+        Assert.ThrowsAny(Of Exception)(Sub() bar.GaugeValueStart = 100)
+        Assert.ThrowsAny(Of Exception)(Sub() bar.GaugeValueEnd = 0)
+        Assert.Equal(New Double() {0, 100}, New Double() {bar.GaugeValueStart, bar.GaugeValueEnd})
     End Sub
 
 End Class

@@ -20,6 +20,12 @@ Public Class XmlDataStoreTests
         Assert.True(reader.GetBool("Grid", "Shown", False))
         Assert.Equal("none", reader.GetValue("Window", "Missing", "none"))
         Assert.Equal(7, reader.GetInt("Other", "Width", 7))
+        ' A later write before any read keeps the tables already in the file.
+        Dim later As New XmlDataStore(file)
+        later.SetInt("Other", "Width", 9)
+        later.Save()
+        Assert.Equal("Dash", New XmlDataStore(file).GetValue("Window", "Title", "none"))
+        Assert.Equal(9, New XmlDataStore(file).GetInt("Other", "Width", 7))
     End Sub
 
     <Fact>
@@ -33,6 +39,11 @@ Public Class XmlDataStoreTests
         nowhere.SetValue("Window", "Title", "Dash", False)
         Assert.Null(nowhere.GetValue("Window", "Title", "none"))
         Assert.True(nowhere.GetBool("Window", "Title", True))
+        ' Saving with nothing written or read writes nothing.
+        nowhere.Save()
+        Dim unread As String = Path.Combine(NewTemplatesFolder(), "unread.xml")
+        Call New XmlDataStore(unread).Save()
+        Assert.False(System.IO.File.Exists(unread))
     End Sub
 
 End Class
