@@ -12,13 +12,13 @@ NotInheritable Class ButtonGauge
 
     ''' <summary>
     ''' The click rectangle doubles as the gauge bounds: left and top become the origin, width goes
-    ''' to _diameter and height to _boundsDiameter.
+    ''' to _width and height to _height.
     ''' </summary>
-    Private Sub New(ByVal sName As String, ByVal sImage As String, ByVal sAction As String, ByVal clickRect As RectangleF, ByVal labelOffsetX As Integer, ByVal labelOffsetY As Integer, ByVal sLogReference As String)
+    Private Sub New(ByVal sName As String, ByVal sImage As String, ByVal sAction As String, ByVal clickRect As RectangleF, ByVal labelOffsetX As Integer, ByVal labelOffsetY As Integer, ByVal sNotes As String)
 
         Me.GaugeName = sName
-        SetDirection(String.Empty)
-        SetLogReference(sLogReference)
+        SetLogReference(String.Empty)
+        SetNotes(sNotes)
         ButtonImage = sImage
         _actionName = sAction
         _clickRect = clickRect
@@ -26,8 +26,8 @@ NotInheritable Class ButtonGauge
         _labelOffsetY = labelOffsetY
         _originX = CInt(clickRect.Left)
         _originY = CInt(clickRect.Top)
-        _diameter = CInt(clickRect.Width)
-        _boundsDiameter = CInt(clickRect.Height)
+        _width = CInt(clickRect.Width)
+        _height = CInt(clickRect.Height)
         ' Clear the flag set by the property assignments above, since building the gauge is not an
         ' edit.
         SetRedrawNeeded(False)
@@ -78,8 +78,8 @@ NotInheritable Class ButtonGauge
         parts(7) = ClickArea.Height.ToString()
         parts(8) = LabelPosition.X.ToString()
         parts(9) = LabelPosition.Y.ToString()
-        ' Encoding keeps the log reference on a single line.
-        parts(10) = ParseHelpers.EncodeNewlines(GetLogReference())
+        ' Encoding keeps the notes on a single line.
+        parts(10) = ParseHelpers.EncodeNewlines(GetNotes())
         Return String.Join(",", parts)
 
     End Function

@@ -12,11 +12,11 @@ Friend NotInheritable Class ButtonGauge2
     Friend _templateFileName As String
 
 #Region "Constructor"
-    Private Sub New(ByVal newGaugeName As String, ByVal newButtonImage As String, ByVal TemplateFile As String, ByVal position As RectangleF, ByVal LabelOffsetX As Integer, ByVal LabelOffsetY As Integer, ByVal BrowserStyleCss As String)
+    Private Sub New(ByVal newGaugeName As String, ByVal newButtonImage As String, ByVal TemplateFile As String, ByVal position As RectangleF, ByVal LabelOffsetX As Integer, ByVal LabelOffsetY As Integer, ByVal notes As String)
 
         GaugeName = newGaugeName
-        SetDirection(String.Empty)
-        SetLogReference(BrowserStyleCss)
+        SetLogReference(String.Empty)
+        SetNotes(notes)
         ' Set through the property so the bitmap is loaded. That setter flags a redraw, which the
         ' last line clears.
         ButtonImage = newButtonImage
@@ -27,8 +27,8 @@ Friend NotInheritable Class ButtonGauge2
 
         _originX = CInt(position.Left)
         _originY = CInt(position.Top)
-        _diameter = CInt(position.Width)
-        _boundsDiameter = CInt(position.Height)
+        _width = CInt(position.Width)
+        _height = CInt(position.Height)
 
         ' A freshly built gauge starts with no pending edit.
         SetRedrawNeeded(False)
@@ -79,7 +79,7 @@ Friend NotInheritable Class ButtonGauge2
         values(7) = ClickArea.Height.ToString()
         values(8) = LabelPosition.X.ToString()
         values(9) = LabelPosition.Y.ToString()
-        values(10) = ParseHelpers.EncodeNewlines(GetLogReference())
+        values(10) = ParseHelpers.EncodeNewlines(GetNotes())
         Return String.Join(StringResolver.Resolve(-858190943), values)
 
     End Function

@@ -34,8 +34,8 @@ Friend MustInherit Class ButtonGaugeBase
                 ' Offset move the button with it.
                 _originX = value.X
                 _originY = value.Y
-                _diameter = value.Width
-                _boundsDiameter = value.Height
+                _width = value.Width
+                _height = value.Height
                 SetRedrawNeeded(True)
             End If
         End Set
@@ -95,8 +95,8 @@ Friend MustInherit Class ButtonGaugeBase
         MyBase.Offset(OffsetWidth, OffsetHeight, OffsetLeft, OffsetTop)
         _clickRect.X = _originX
         _clickRect.Y = _originY
-        _clickRect.Width = _diameter
-        _clickRect.Height = _boundsDiameter
+        _clickRect.Width = _width
+        _clickRect.Height = _height
     End Sub
 #End Region
 End Class

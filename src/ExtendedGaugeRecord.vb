@@ -8,7 +8,7 @@ Friend NotInheritable Class ExtendedGaugeRecord
 
     Public Sub New(ByVal rowstring() As String)
         MyBase.New(rowstring, False)
-        SetLogReference(ParseHelpers.DecodeNewlines(rowstring(20)))
+        SetNotes(ParseHelpers.DecodeNewlines(rowstring(20)))
         SetRedrawNeeded(False)
     End Sub
 

@@ -2,7 +2,7 @@ Imports ParseHelpers
 
 ''' <summary>
 ''' Design surface for one layout file. Gauge list order is both draw order and save order: later
-''' entries paint over earlier ones. A gauge with _isLocked is the one that keyboard, context menu
+''' entries paint over earlier ones. A gauge with _isSelected is the one that keyboard, context menu
 ''' and link commands act on.
 ''' </summary>
 Friend NotInheritable Class GaugeCanvas
@@ -26,7 +26,7 @@ Friend NotInheritable Class GaugeCanvas
     Public Gauges As New List(Of GaugeBase)
     ''' <summary>
     ''' While this holds a binding, the cursor shows a cross, and releasing the mouse applies it to
-    ''' the gauge with _isLocked.
+    ''' the gauge with _isSelected.
     ''' </summary>
     Private _copiedgauge As TextLayoutOptions
     ''' <summary>Set with every gauge's flag by SetAllModified, so it holds when no gauge is left.</summary>
@@ -164,9 +164,9 @@ Friend NotInheritable Class GaugeCanvas
     Public Sub BuildNameIndex()
         Dim namedictionary As New Dictionary(Of String, Double)
         For Each gauge As GaugeBase In Gauges
-            If String.IsNullOrEmpty(gauge.GetDirectionName()) = False Then
-                If namedictionary.ContainsKey(gauge.GetDirectionName().ToUpperInvariant) = False Then
-                    namedictionary.Add(gauge.GetDirectionName().ToUpperInvariant, gauge._currentValue)
+            If String.IsNullOrEmpty(gauge.GetLogReference()) = False Then
+                If namedictionary.ContainsKey(gauge.GetLogReference().ToUpperInvariant) = False Then
+                    namedictionary.Add(gauge.GetLogReference().ToUpperInvariant, gauge._currentValue)
                 End If
             End If
         Next
@@ -255,15 +255,15 @@ Friend NotInheritable Class GaugeCanvas
             gauge.DrawGauge(G)
         Next
 
-        ' Only the first gauge in list order with _isEnabled (solid) or _isSelected (dashed) gets
+        ' Only the first gauge in list order with _isPressed (solid) or _isHovered (dashed) gets
         ' a green outline. Gauges with neither are skipped.
         For Each gauge As GaugeBase In Gauges
-            Dim rect = New Rectangle(gauge._originX, gauge._originY, gauge._diameter, gauge._boundsDiameter)
-            If gauge._isEnabled Then
+            Dim rect = New Rectangle(gauge._originX, gauge._originY, gauge._width, gauge._height)
+            If gauge._isPressed Then
                 Using pen As New Pen(Color.YellowGreen, 2)
                     G.DrawRectangle(pen, rect)
                 End Using
-            ElseIf gauge._isSelected Then
+            ElseIf gauge._isHovered Then
                 Using pen As New Pen(Color.YellowGreen, 2)
                     pen.DashStyle = Drawing2D.DashStyle.Dash
                     G.DrawRectangle(pen, rect)
@@ -274,10 +274,10 @@ Friend NotInheritable Class GaugeCanvas
             Exit For
         Next
 
-        ' Every gauge with _isLocked gets a red outline, drawn last so it sits over the green one.
+        ' Every gauge with _isSelected gets a red outline, drawn last so it sits over the green one.
         For Each gauge As GaugeBase In Gauges
-            Dim rect = New Rectangle(gauge._originX, gauge._originY, gauge._diameter, gauge._boundsDiameter)
-            If gauge._isLocked Then
+            Dim rect = New Rectangle(gauge._originX, gauge._originY, gauge._width, gauge._height)
+            If gauge._isSelected Then
                 Using pen As New Pen(Color.Red, 2)
                     G.DrawRectangle(pen, rect)
                 End Using
@@ -296,18 +296,18 @@ Friend NotInheritable Class GaugeCanvas
     Protected Overrides Sub OnMouseMove(ByVal e As System.Windows.Forms.MouseEventArgs)
         MyBase.OnMouseMove(e)
         Dim EffectedGauge As Boolean = False
-        ' _isEnabled is set only by OnMouseDown and cleared by OnMouseUp, so this branch runs only
-        ' during a press. _extraWidth/_extraHeight hold the previous mouse position, making
+        ' _isPressed is set only by OnMouseDown and cleared by OnMouseUp, so this branch runs only
+        ' during a press. _lastMouseX/_lastMouseY hold the previous mouse position, making
         ' movex/movey the step since the last event.
         For Each gauge As GaugeBase In Gauges
-            If gauge._isEnabled Then
-                Dim movex As Integer = e.X - gauge._extraWidth
-                Dim movey As Integer = e.Y - gauge._extraHeight
+            If gauge._isPressed Then
+                Dim movex As Integer = e.X - gauge._lastMouseX
+                Dim movey As Integer = e.Y - gauge._lastMouseY
                 If movex = 0 And movey = 0 Then Exit For
                 gauge.SetRedrawNeeded(True)
-                gauge._extraWidth = e.X
-                gauge._extraHeight = e.Y
-                Select Case gauge._valueUnits
+                gauge._lastMouseX = e.X
+                gauge._lastMouseY = e.Y
+                Select Case gauge._hitZone
                     Case HitZone.Whole
                         gauge.Translate(movex, movey)
                     ' For edge and corner zones, a shift of the top or left edge is paired with
@@ -322,44 +322,44 @@ Friend NotInheritable Class GaugeCanvas
                     Case HitZone.East
                         gauge.Offset(0, 0, movex, 0)
                     Case HitZone.NorthWest
-                        ' Shift keeps width/height at the ratio stored in _extraScale at mouse
+                        ' Shift keeps width/height at the ratio stored in _aspectRatio at mouse
                         ' down. Example: 100x50 (scale 2) dragged 10 left from the north-west
                         ' corner gives movey = -(100-10)/2 + 50 = 5, so the result is 90x45. A
                         ' scale of 0 disables this.
-                        If My.Computer.Keyboard.ShiftKeyDown And gauge._extraScale > 0.0 Then
+                        If My.Computer.Keyboard.ShiftKeyDown And gauge._aspectRatio > 0.0 Then
                             If Math.Abs(movex) > Math.Abs(movey) Then
-                                movey = (-(gauge._diameter - movex)) / gauge._extraScale + gauge._boundsDiameter
+                                movey = (-(gauge._width - movex)) / gauge._aspectRatio + gauge._height
                             Else
-                                movex = (-(gauge._boundsDiameter - movey)) * gauge._extraScale + gauge._diameter
+                                movex = (-(gauge._height - movey)) * gauge._aspectRatio + gauge._width
                             End If
                         End If
                         gauge.Offset(movex, movey, -movex, -movey)
                     Case HitZone.NorthEast
-                        If My.Computer.Keyboard.ShiftKeyDown And gauge._extraScale > 0.0 Then
+                        If My.Computer.Keyboard.ShiftKeyDown And gauge._aspectRatio > 0.0 Then
                             If Math.Abs(movex) > Math.Abs(movey) Then
-                                movey = (-(gauge._diameter + movex)) / gauge._extraScale + gauge._boundsDiameter
+                                movey = (-(gauge._width + movex)) / gauge._aspectRatio + gauge._height
                             Else
-                                movex = ((gauge._boundsDiameter - movey)) * gauge._extraScale - gauge._diameter
+                                movex = ((gauge._height - movey)) * gauge._aspectRatio - gauge._width
                             End If
                         End If
                         gauge.Offset(0, movey, movex, -movey)
                     Case HitZone.SouthWest
-                        If My.Computer.Keyboard.ShiftKeyDown And gauge._extraScale > 0.0 Then
+                        If My.Computer.Keyboard.ShiftKeyDown And gauge._aspectRatio > 0.0 Then
                             If Math.Abs(movex) > Math.Abs(movey) Then
-                                movey = (gauge._diameter - movex) / gauge._extraScale - gauge._boundsDiameter
+                                movey = (gauge._width - movex) / gauge._aspectRatio - gauge._height
                             Else
-                                movex = (-(gauge._boundsDiameter + movey)) * gauge._extraScale + gauge._diameter
+                                movex = (-(gauge._height + movey)) * gauge._aspectRatio + gauge._width
                             End If
                         End If
                         gauge.Offset(movex, 0, -movex, movey)
                     Case HitZone.SouthEast
-                        If My.Computer.Keyboard.ShiftKeyDown And gauge._extraScale > 0.0 Then
+                        If My.Computer.Keyboard.ShiftKeyDown And gauge._aspectRatio > 0.0 Then
                             If Math.Abs(movex) > Math.Abs(movey) Then
                                 ' Example: 100x50 (scale 2) with movex 10 gives movey = (100+10)/2
                                 ' - 50 = 5, so the result is 110x55.
-                                movey = (gauge._diameter + movex) / gauge._extraScale - gauge._boundsDiameter
+                                movey = (gauge._width + movex) / gauge._aspectRatio - gauge._height
                             Else
-                                movex = (gauge._boundsDiameter + movey) * gauge._extraScale - gauge._diameter
+                                movex = (gauge._height + movey) * gauge._aspectRatio - gauge._width
                             End If
                         End If
                         gauge.Offset(0, 0, movex, movey)
@@ -370,15 +370,15 @@ Friend NotInheritable Class GaugeCanvas
             End If
         Next
         ' With no drag in progress, this tracks hover. HoverEntered/HoverLeft fire only when
-        ' _isSelected actually changes.
+        ' _isHovered actually changes.
         If EffectedGauge = False Then
             Dim ChangeCursor As Boolean = True
             For Each gauge As GaugeBase In Gauges
-                Dim rect As New Rectangle(gauge._originX, gauge._originY, gauge._diameter, gauge._boundsDiameter)
+                Dim rect As New Rectangle(gauge._originX, gauge._originY, gauge._width, gauge._height)
                 If rect.Contains(e.X, e.Y) Then
-                    ' Resize cursors are shown only over the gauge with _isLocked, matching the
+                    ' Resize cursors are shown only over the gauge with _isSelected, matching the
                     ' hit zones OnMouseDown would choose.
-                    If gauge._isLocked Then
+                    If gauge._isSelected Then
                         Select Case DetermineMode(rect, e.X, e.Y)
                             Case HitZone.North, HitZone.South
                                 Cursor = Cursors.SizeNS
@@ -394,13 +394,13 @@ Friend NotInheritable Class GaugeCanvas
                                 ChangeCursor = False
                         End Select
                     End If
-                    If gauge._isSelected = False Then
-                        gauge._isSelected = True
+                    If gauge._isHovered = False Then
+                        gauge._isHovered = True
                         RaiseEvent HoverEntered(gauge)
                         Invalidate()
                     End If
-                ElseIf gauge._isSelected Then
-                    gauge._isSelected = False
+                ElseIf gauge._isHovered Then
+                    gauge._isHovered = False
                     RaiseEvent HoverLeft(gauge)
                     Invalidate()
                 End If
@@ -420,11 +420,11 @@ Friend NotInheritable Class GaugeCanvas
         For Each gauge As GaugeBase In Gauges
             ' A held link source is applied on every release over the canvas, not only on a click
             ' on the target.
-            If gauge._isLocked And _copiedgauge IsNot Nothing Then
+            If gauge._isSelected And _copiedgauge IsNot Nothing Then
                 gauge.SetBinding(_copiedgauge)
             End If
-            If gauge._isEnabled Then
-                gauge._isEnabled = False
+            If gauge._isPressed Then
+                gauge._isPressed = False
                 ' GaugeMoved fires on every release after a press on a gauge, even if the mouse
                 ' did not move.
                 RaiseEvent GaugeMoved(gauge)
@@ -435,7 +435,7 @@ Friend NotInheritable Class GaugeCanvas
     Protected Overrides Sub OnMouseLeave(ByVal e As System.EventArgs)
         MyBase.OnMouseLeave(e)
         For Each gauge As GaugeBase In Gauges
-            gauge._isSelected = False
+            gauge._isHovered = False
         Next
         Invalidate()
     End Sub
@@ -479,22 +479,22 @@ Friend NotInheritable Class GaugeCanvas
         Dim FocusHasBeenEstablished As Boolean = False
         ' The first gauge in list order whose rectangle contains the point takes the press.
         For Each gauge As GaugeBase In Gauges
-            Dim rect = New Rectangle(gauge._originX, gauge._originY, gauge._diameter, gauge._boundsDiameter)
+            Dim rect = New Rectangle(gauge._originX, gauge._originY, gauge._width, gauge._height)
             If (rect.Contains(e.X, e.Y)) Then
-                gauge._extraWidth = e.X
-                gauge._extraHeight = e.Y
+                gauge._lastMouseX = e.X
+                gauge._lastMouseY = e.Y
                 ' The width/height ratio is stored for Shift-resizing. It is 0 when either side is
                 ' 0, which turns the ratio lock off.
-                gauge._extraScale = If(gauge._diameter = 0 Or gauge._boundsDiameter = 0, 0.0, gauge._diameter / gauge._boundsDiameter)
-                gauge._isEnabled = True
-                gauge._valueUnits = DetermineMode(rect, e.X, e.Y)
+                gauge._aspectRatio = If(gauge._width = 0 Or gauge._height = 0, 0.0, gauge._width / gauge._height)
+                gauge._isPressed = True
+                gauge._hitZone = DetermineMode(rect, e.X, e.Y)
                 FocusHasBeenEstablished = True
-                If gauge._isLocked = False Then
-                    gauge._isLocked = True
+                If gauge._isSelected = False Then
+                    gauge._isSelected = True
                     For Each othergauge As GaugeBase In Gauges
                         ' Every other gauge is unlocked, even one that shares this gauge's name.
-                        If othergauge IsNot gauge And othergauge._isLocked = True Then
-                            othergauge._isLocked = False
+                        If othergauge IsNot gauge And othergauge._isSelected = True Then
+                            othergauge._isSelected = False
                             RaiseEvent GaugeDeselected(othergauge)
                         End If
                     Next
@@ -506,8 +506,8 @@ Friend NotInheritable Class GaugeCanvas
         Next
         If FocusHasBeenEstablished = False Then
             For Each othergauge As GaugeBase In Gauges
-                If othergauge._isLocked Then
-                    othergauge._isLocked = False
+                If othergauge._isSelected Then
+                    othergauge._isSelected = False
                     Invalidate()
                     RaiseEvent GaugeDeselected(othergauge)
                 End If
@@ -520,7 +520,7 @@ Friend NotInheritable Class GaugeCanvas
     End Sub
     ''' <summary>
     ''' Handled here because Tab and the arrow keys would otherwise move focus between controls.
-    ''' When nothing has _isLocked the helpers return False, so the key is reported as unhandled.
+    ''' When nothing has _isSelected the helpers return False, so the key is reported as unhandled.
     ''' </summary>
     Protected Overrides Function ProcessCmdKey(ByRef msg As System.Windows.Forms.Message, ByVal keyData As System.Windows.Forms.Keys) As Boolean
         Dim WM_KEYDOWN As Integer = &H100
@@ -547,8 +547,8 @@ Friend NotInheritable Class GaugeCanvas
     Private Function AugGaugeFocusTo(ByVal movementvalue As Integer) As Boolean
         For index As Integer = 0 To Gauges.Count - 1
             Dim gauge As GaugeBase = Gauges.Item(index)
-            If gauge._isLocked Then
-                gauge._isLocked = False
+            If gauge._isSelected Then
+                gauge._isSelected = False
                 RaiseEvent GaugeDeselected(gauge)
                 ' Wraps around the list. Example: with 5 gauges, moving +1 from index 4 gives 5,
                 ' which becomes 0. The loop index change is harmless because the function returns
@@ -561,7 +561,7 @@ Friend NotInheritable Class GaugeCanvas
                 End If
 
                 gauge = Gauges.Item(index)
-                gauge._isLocked = True
+                gauge._isSelected = True
                 Refresh()
 
                 RaiseEvent GaugeSelected(gauge)
@@ -572,7 +572,7 @@ Friend NotInheritable Class GaugeCanvas
     End Function
     Private Function AugGaugeFocusMoveTo(ByVal x As Integer, ByVal y As Integer) As Boolean
         For Each gauge As GaugeBase In Gauges
-            If gauge._isLocked Then
+            If gauge._isSelected Then
                 gauge.Translate(x, y)
                 Refresh()
                 RaiseEvent GaugeMoved(gauge)
@@ -585,7 +585,7 @@ Friend NotInheritable Class GaugeCanvas
         ' Returns immediately after RemoveAt, so the loop never reads past the shortened list.
         ' Deselected is raised before Removed.
         For index As Integer = 0 To Gauges.Count - 1
-            If Gauges.Item(index)._isLocked Then
+            If Gauges.Item(index)._isSelected Then
                 RaiseEvent GaugeDeselected(Gauges.Item(index))
                 RaiseEvent GaugeRemoved(Gauges.Item(index))
                 Gauges.RemoveAt(index)
@@ -604,7 +604,7 @@ Friend NotInheritable Class GaugeCanvas
         ' loop.
         For index As Integer = 0 To Gauges.Count - 1
             Dim gauge As GaugeBase = Gauges.Item(index)
-            If gauge._isLocked Then
+            If gauge._isSelected Then
                 ' The copy is made by writing the gauge out as a log line and parsing it back. It
                 ' is offset 10 pixels right and down so it does not hide the original.
                 Dim gauge2 As GaugeBase = GaugeFactory.Create(gauge.ToLogLine().Split(","c))
@@ -655,11 +655,11 @@ Friend NotInheritable Class GaugeCanvas
     Private Sub MoveGaugeToBack()
         For index As Integer = 0 To Gauges.Count - 1
             Dim GCurrent As GaugeBase = Gauges.Item(index)
-            If GCurrent._isLocked Then
+            If GCurrent._isSelected Then
 
                 Dim x1current As Integer = GCurrent._originX
                 Dim y1current As Integer = GCurrent._originY
-                Dim rectCurrent As New Rectangle(x1current, y1current, GCurrent._diameter, GCurrent._boundsDiameter)
+                Dim rectCurrent As New Rectangle(x1current, y1current, GCurrent._width, GCurrent._height)
 
 
                 Dim x1i, y1i As Integer
@@ -673,7 +673,7 @@ Friend NotInheritable Class GaugeCanvas
                     Dim GI As GaugeBase = Gauges.Item(i)
                     x1i = GI._originX
                     y1i = GI._originY
-                    rectI = New Rectangle(x1i, y1i, GI._diameter, GI._boundsDiameter)
+                    rectI = New Rectangle(x1i, y1i, GI._width, GI._height)
                     If rectCurrent.IntersectsWith(rectI) Then
                         For k As Integer = index To i + 1 Step -1
                             GaugeListUtilities.SwapItems(Gauges, k, k - 1)
@@ -689,11 +689,11 @@ Friend NotInheritable Class GaugeCanvas
     Private Sub MoveGaugeToFront()
         For index As Integer = 0 To Gauges.Count - 1
             Dim GCurrent As GaugeBase = Gauges.Item(index)
-            If GCurrent._isLocked Then
+            If GCurrent._isSelected Then
 
                 Dim x1current As Integer = GCurrent._originX
                 Dim y1current As Integer = GCurrent._originY
-                Dim rectCurrent As New Rectangle(x1current, y1current, GCurrent._diameter, GCurrent._boundsDiameter)
+                Dim rectCurrent As New Rectangle(x1current, y1current, GCurrent._width, GCurrent._height)
 
 
                 Dim x1i, y1i As Integer
@@ -707,7 +707,7 @@ Friend NotInheritable Class GaugeCanvas
                     x1i = GI._originX
                     y1i = GI._originY
 
-                    rectI = New Rectangle(x1i, y1i, GI._diameter, GI._boundsDiameter)
+                    rectI = New Rectangle(x1i, y1i, GI._width, GI._height)
                     If rectCurrent.IntersectsWith(rectI) Then
                         For k As Integer = index To i - 1
                             GaugeListUtilities.SwapItems(Gauges, k, k + 1)
@@ -720,13 +720,13 @@ Friend NotInheritable Class GaugeCanvas
         Next
     End Sub
     ''' <summary>
-    ''' The first call takes the binding from the gauge with _isLocked, and stays Nothing if there
+    ''' The first call takes the binding from the gauge with _isSelected, and stays Nothing if there
     ''' is none. The next call clears it.
     ''' </summary>
     Public Sub ToggleLinkSource()
         If _copiedgauge Is Nothing Then
             For Each gauge As GaugeBase In Gauges
-                If gauge._isLocked Then
+                If gauge._isSelected Then
                     _copiedgauge = gauge.GetBinding()
                     Exit For
                 End If

@@ -23,11 +23,11 @@ Friend NotInheritable Class ImageArcGauge : Inherits PointerGauge
     ''' Checks the angle and value ranges, then caches the bounding box from the centre and radius.
     ''' Throws on a bad start angle, rotation or value range.
     ''' </summary>
-    Private Sub New(ByVal name As String, ByVal direction As String, ByVal x As Integer, ByVal y As Integer, ByVal radius As Single, ByVal radiusInner As Single, ByVal degreesStart As Integer, ByVal degreesRotate As Integer, ByVal valueStart As Double, ByVal valueEnd As Double, ByVal clipRectangle As Rectangle, ByVal clipEnabled As Boolean, ByVal capImageFile As String, ByVal imagePath As String, ByVal anticlockwise As Boolean, ByVal logRef As String)
+    Private Sub New(ByVal name As String, ByVal logRef As String, ByVal x As Integer, ByVal y As Integer, ByVal radius As Single, ByVal radiusInner As Single, ByVal degreesStart As Integer, ByVal degreesRotate As Integer, ByVal valueStart As Double, ByVal valueEnd As Double, ByVal clipRectangle As Rectangle, ByVal clipEnabled As Boolean, ByVal capImageFile As String, ByVal imagePath As String, ByVal anticlockwise As Boolean, ByVal notes As String)
 
         Me.GaugeName = name
-        Me.SetDirection(direction)
         Me.SetLogReference(logRef)
+        Me.SetNotes(notes)
         Me._centerX = x
         Me._centerY = y
         Me._radius = radius
@@ -71,9 +71,9 @@ Friend NotInheritable Class ImageArcGauge : Inherits PointerGauge
         ' and diameter 100.
         Me._originX = CInt(x - radius)
         Me._originY = CInt(y - radius)
-        Me._diameter = CInt(2.0F * radius)
-        Me._boundsDiameter = Me._diameter
-        ' GaugeName and SetLogReference above flag a redraw, so the flag is cleared last to leave
+        Me._width = CInt(2.0F * radius)
+        Me._height = Me._width
+        ' GaugeName and SetNotes above flag a redraw, so the flag is cleared last to leave
         ' a new gauge unflagged.
         Me.SetRedrawNeeded(False)
 
@@ -176,7 +176,7 @@ Friend NotInheritable Class ImageArcGauge : Inherits PointerGauge
         parts(18) = IsAnticlockWise
         parts(19) = String.Empty
         parts(20) = String.Empty
-        parts(21) = ParseHelpers.EncodeNewlines(GetLogReference())
+        parts(21) = ParseHelpers.EncodeNewlines(GetNotes())
         Return String.Join(StringResolver.Resolve(-858190943), parts)
     End Function
 
@@ -285,22 +285,22 @@ Friend MustInherit Class GaugeBase
 #Region " Variables "
 
     Protected _gaugeName As String
+    Private _notes As String
     Private _logReference As String
-    Private _directionName As String
     Friend _currentValue As Double
-    Friend _secondaryValue As Double
-    Friend _diameter As Integer
-    Friend _boundsDiameter As Integer
+    Friend _peakValue As Double
+    Friend _width As Integer
+    Friend _height As Integer
     Friend _originY As Integer
     Friend _originX As Integer
-    Friend _valueUnits As ParseHelpers.HitZone
+    Friend _hitZone As ParseHelpers.HitZone
     Friend _valueUnit As ParseHelpers.ValueUnit
-    Friend _isEnabled As Boolean
+    Friend _isPressed As Boolean
+    Friend _isHovered As Boolean
     Friend _isSelected As Boolean
-    Friend _isLocked As Boolean
-    Friend _extraWidth As Integer
-    Friend _extraHeight As Integer
-    Friend _extraScale As Double
+    Friend _lastMouseX As Integer
+    Friend _lastMouseY As Integer
+    Friend _aspectRatio As Double
     Private _redrawNeeded As Boolean
 
 #End Region
@@ -340,14 +340,14 @@ Friend MustInherit Class GaugeBase
         End Set
     End Property
 
-    Public Function GetLogReference() As String
-        Return _logReference
+    Public Function GetNotes() As String
+        Return _notes
     End Function
 
-    Public Sub SetLogReference(ByVal value As String)
+    Public Sub SetNotes(ByVal value As String)
         ' A redraw is flagged only on change, whereas GaugeName flags one on every set.
-        If _logReference <> value Then
-            _logReference = value
+        If _notes <> value Then
+            _notes = value
             SetRedrawNeeded(True)
         End If
     End Sub
@@ -371,15 +371,15 @@ Friend MustInherit Class GaugeBase
         _redrawNeeded = value
     End Sub
 
-    Friend Function GetDirectionName() As String
-        Return _directionName
+    Friend Function GetLogReference() As String
+        Return _logReference
     End Function
 
     ''' <summary>
-    ''' The value unit is derived from the direction name, and any name not listed gives None. The
+    ''' The value unit is derived from the log reference, and any name not listed gives None. The
     ''' name is stored in every case.
     ''' </summary>
-    Friend Sub SetDirection(ByVal value As String)
+    Friend Sub SetLogReference(ByVal value As String)
         Select Case value
             Case StringResolver.Resolve(-858190200), StringResolver.Resolve(-858190190), StringResolver.Resolve(-858190111), StringResolver.Resolve(-858190093), StringResolver.Resolve(-858190144)
                 _valueUnit = ParseHelpers.ValueUnit.Milli
@@ -390,7 +390,7 @@ Friend MustInherit Class GaugeBase
             Case Else
                 _valueUnit = ParseHelpers.ValueUnit.None
         End Select
-        _directionName = value
+        _logReference = value
     End Sub
 
     Friend Overridable Sub Translate(ByVal dx As Integer, ByVal dy As Integer)
@@ -399,14 +399,14 @@ Friend MustInherit Class GaugeBase
     End Sub
 
     ''' <summary>
-    ''' dWidth changes _diameter and dHeight changes _boundsDiameter, so the two can differ after
+    ''' dWidth changes _width and dHeight changes _height, so the two can differ after
     ''' this call.
     ''' </summary>
     Friend Overridable Sub Offset(ByVal dx As Integer, ByVal dy As Integer, ByVal dWidth As Integer, ByVal dHeight As Integer)
         _originX += dx
         _originY += dy
-        _diameter += dWidth
-        _boundsDiameter += dHeight
+        _width += dWidth
+        _height += dHeight
     End Sub
 
     Friend Overridable Function GetBinding() As ParseHelpers.TextLayoutOptions

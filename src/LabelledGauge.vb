@@ -36,7 +36,7 @@ Friend Class LabelledGauge
         PeakOffset = New Point(ParseHelpers.ParseInteger(rowstring(21)), ParseHelpers.ParseInteger(rowstring(22)))
         PeakValueFontSize = ParseHelpers.ParseInteger(rowstring(23))
         PeakValueAlignment = [Enum].Parse(GetType(StringAlignment), rowstring(24))
-        SetLogReference(ParseHelpers.DecodeNewlines(rowstring(25)))
+        SetNotes(ParseHelpers.DecodeNewlines(rowstring(25)))
         SetRedrawNeeded(False)
     End Sub
 
@@ -82,12 +82,12 @@ Friend Class LabelledGauge
     <DisplayName("Log Reference")>
     Public Property LogReference As String
         Get
-            Return GetDirectionName()
+            Return GetLogReference()
         End Get
 
         Set(value As String)
-            If GetDirectionName() <> value Then
-                SetDirection(value)
+            If GetLogReference() <> value Then
+                SetLogReference(value)
                 SetRedrawNeeded(True)
             End If
         End Set
@@ -98,16 +98,16 @@ Friend Class LabelledGauge
     <Description("Size of the gauge")>
     Public Property GaugeSize As Size
         Get
-            Return New Size(_diameter, _boundsDiameter)
+            Return New Size(_width, _height)
         End Get
 
         Set(value As Size)
-            ' Writes both _bounds and the base size fields. Offset rebuilds _bounds from _diameter
-            ' and _boundsDiameter, so the two must stay in step.
+            ' Writes both _bounds and the base size fields. Offset rebuilds _bounds from _width
+            ' and _height, so the two must stay in step.
             _bounds.Width = value.Width
             _bounds.Height = value.Height
-            _diameter = value.Width
-            _boundsDiameter = value.Height
+            _width = value.Width
+            _height = value.Height
             SetRedrawNeeded(True)
         End Set
     End Property
@@ -318,9 +318,9 @@ Friend Class LabelledGauge
     Public Property ShowPeakOptions As String
         Get
             Select Case _peakSetting.Mode
-                Case ParseHelpers.PeakMode.UnderPeak
+                Case ParseHelpers.PeakMode.Show
                     Return StringResolver.Resolve(-858189983)
-                Case ParseHelpers.PeakMode.BelowPeak
+                Case ParseHelpers.PeakMode.CurrentValue
                     Return StringResolver.Resolve(-858190049)
                 Case Else
                     Return StringResolver.Resolve(-858191348)
@@ -334,10 +334,10 @@ Friend Class LabelledGauge
                     ' Enabled is written on every call, but a redraw is flagged only when Mode
                     ' changes.
                     _peakSetting.Enabled = True
-                    tempOption = ParseHelpers.PeakMode.UnderPeak
+                    tempOption = ParseHelpers.PeakMode.Show
                 Case StringResolver.Resolve(-858190049)
                     _peakSetting.Enabled = True
-                    tempOption = ParseHelpers.PeakMode.BelowPeak
+                    tempOption = ParseHelpers.PeakMode.CurrentValue
                 Case Else
                     _peakSetting.Enabled = False
                     tempOption = ParseHelpers.PeakMode.None
@@ -430,7 +430,7 @@ Friend Class LabelledGauge
         lineParts(22) = PeakOffset.Y.ToString
         lineParts(23) = PeakValueFontSize.ToString
         lineParts(24) = PeakValueAlignment.ToString
-        lineParts(25) = ParseHelpers.EncodeNewlines(GetLogReference())
+        lineParts(25) = ParseHelpers.EncodeNewlines(GetNotes())
         Return String.Join(StringResolver.Resolve(-858190943), lineParts)
     End Function
 
@@ -460,13 +460,13 @@ Friend Class LabelledGauge
         ' The peak is drawn whenever Enabled is set, whichever peak mode is chosen.
         If _peakSetting.Enabled Then
             If DecimalPlaces = 0 Then
-                DrawText(gaugeGraphics, CStr(Math.Round(_secondaryValue, DecimalPlaces)), _peakRect, _peakFontSize, _peakColor, 600, _peakAlignment)
+                DrawText(gaugeGraphics, CStr(Math.Round(_peakValue, DecimalPlaces)), _peakRect, _peakFontSize, _peakColor, 600, _peakAlignment)
             ElseIf DecimalPlaces = 1 Then
-                DrawText(gaugeGraphics, Math.Round(_secondaryValue, DecimalPlaces).ToString(StringResolver.Resolve(-858193202)), _peakRect, _peakFontSize, _peakColor, 600, _peakAlignment)
+                DrawText(gaugeGraphics, Math.Round(_peakValue, DecimalPlaces).ToString(StringResolver.Resolve(-858193202)), _peakRect, _peakFontSize, _peakColor, 600, _peakAlignment)
             ElseIf DecimalPlaces = 2 Then
-                DrawText(gaugeGraphics, Math.Round(_secondaryValue, DecimalPlaces).ToString(StringResolver.Resolve(-858193200)), _peakRect, _peakFontSize, _peakColor, 600, _peakAlignment)
+                DrawText(gaugeGraphics, Math.Round(_peakValue, DecimalPlaces).ToString(StringResolver.Resolve(-858193200)), _peakRect, _peakFontSize, _peakColor, 600, _peakAlignment)
             Else
-                DrawText(gaugeGraphics, Math.Round(_secondaryValue, DecimalPlaces).ToString(StringResolver.Resolve(-858193189) + DecimalPlaces.ToString), _peakRect, _peakFontSize, _peakColor, 600, _peakAlignment)
+                DrawText(gaugeGraphics, Math.Round(_peakValue, DecimalPlaces).ToString(StringResolver.Resolve(-858193189) + DecimalPlaces.ToString), _peakRect, _peakFontSize, _peakColor, 600, _peakAlignment)
             End If
         End If
     End Sub
@@ -507,8 +507,8 @@ Friend Class LabelledGauge
         ' Like Translate, but the size is also rebuilt from the base fields after MyBase.Offset.
         _bounds.X = _originX
         _bounds.Y = _originY
-        _bounds.Width = _diameter
-        _bounds.Height = _boundsDiameter
+        _bounds.Width = _width
+        _bounds.Height = _height
         _peakRect.X = _bounds.X + valueDisplayPosition.X
         _peakRect.Y = _bounds.Y + valueDisplayPosition.Y
         LabelPosition = New Point(labelX, labelY)

@@ -98,7 +98,7 @@ Friend NotInheritable Class MainForm : Inherits System.Windows.Forms.Form
         lbl_GaugeName.Text = (NewBackgroundGauge.GaugeTypeName & " Options:  " & NewBackgroundGauge.GaugeName)
         ' Assigning the text raises txtNotes_TextChanged, which writes the same text back to the
         ' gauge.
-        NotesTextBox.Text = NewBackgroundGauge.GetLogReference()
+        NotesTextBox.Text = NewBackgroundGauge.GetNotes()
         SetOtherComboBox()
         cboSelectGauge.SelectedItem = NewBackgroundGauge.GaugeName
     End Sub
@@ -267,9 +267,9 @@ Friend NotInheritable Class MainForm : Inherits System.Windows.Forms.Form
         Me.TestAllCheckBox.Visible = True
         Me.PeakTrackBar.Minimum = SelectedGauge.GetMinimumValue()
         Me.PeakTrackBar.Maximum = SelectedGauge.GetMaximumValue()
-        Me.PeakTrackBar.Value = If(SelectedGauge._secondaryValue < SelectedGauge.GetMinimumValue(), SelectedGauge.GetMinimumValue(), If(SelectedGauge._secondaryValue > SelectedGauge.GetMaximumValue(), SelectedGauge.GetMaximumValue(), SelectedGauge._secondaryValue))
+        Me.PeakTrackBar.Value = If(SelectedGauge._peakValue < SelectedGauge.GetMinimumValue(), SelectedGauge.GetMinimumValue(), If(SelectedGauge._peakValue > SelectedGauge.GetMaximumValue(), SelectedGauge.GetMaximumValue(), SelectedGauge._peakValue))
         Me.PeakTrackBar.Visible = True
-        Me.txtPeakValue.Text = SelectedGauge._secondaryValue
+        Me.txtPeakValue.Text = SelectedGauge._peakValue
     End Sub
     Private Sub cboSelectGauge_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboSelectGauge.SelectedIndexChanged
         ' Exceptions are swallowed, for example when no canvas is loaded yet.
@@ -284,9 +284,9 @@ Friend NotInheritable Class MainForm : Inherits System.Windows.Forms.Form
         ' Only the gauge whose name matches stays locked. If several gauges share a name, each is
         ' selected in turn and the last one wins.
         For Each gauge As GaugeBase In SelectedPolyBackground.Gauges
-            gauge._isLocked = False
+            gauge._isSelected = False
             If gauge.GaugeName = thename Then
-                gauge._isLocked = True
+                gauge._isSelected = True
                 OnNewBackgroundSelected(gauge)
             End If
         Next
@@ -432,8 +432,8 @@ Friend NotInheritable Class MainForm : Inherits System.Windows.Forms.Form
                 End If
                 SetOtherComboBox()
             ElseIf (e.ChangedItem.Label = "Peak Value") Or (e.ChangedItem.Label = "Test Peak Value") Then
-                If SelectedGauge._secondaryValue > SelectedGauge.GetMaximumValue() Then
-                    SelectedGauge._secondaryValue = SelectedGauge.GetMaximumValue()
+                If SelectedGauge._peakValue > SelectedGauge.GetMaximumValue() Then
+                    SelectedGauge._peakValue = SelectedGauge.GetMaximumValue()
                 End If
                 SetOtherComboBox()
             End If
@@ -497,10 +497,10 @@ Friend NotInheritable Class MainForm : Inherits System.Windows.Forms.Form
                 ' bounds equal PeakTrackBar's here.
                 Dim percent As Double = (tempvalue - CurrentTrackBar.Minimum) / (CurrentTrackBar.Maximum - CurrentTrackBar.Minimum)
                 For Each gauge As GaugeBase In SelectedPolyBackground.Gauges
-                    gauge._secondaryValue = gauge.GetMinimumValue() + (gauge.GetMaximumValue() - gauge.GetMinimumValue()) * percent
+                    gauge._peakValue = gauge.GetMinimumValue() + (gauge.GetMaximumValue() - gauge.GetMinimumValue()) * percent
                 Next
             Else
-                SelectedGauge._secondaryValue = tempvalue
+                SelectedGauge._peakValue = tempvalue
             End If
             SelectedPolyBackground.Invalidate()
         Catch
@@ -595,7 +595,7 @@ Friend NotInheritable Class MainForm : Inherits System.Windows.Forms.Form
 
     Private Sub txtNotes_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles NotesTextBox.TextChanged
         If SelectedGauge IsNot Nothing Then
-            SelectedGauge.SetLogReference(NotesTextBox.Text)
+            SelectedGauge.SetNotes(NotesTextBox.Text)
         End If
     End Sub
 

@@ -15,11 +15,11 @@ Friend NotInheritable Class NeedleGauge
             ByVal centerX As Integer, ByVal centerY As Integer, ByVal radius As Single, ByVal DegreesStart As Integer, _
             ByVal degreesRotate As Integer, ByVal valueStart As Double, ByVal valueEnd As Double, _
             ByVal clipRectangle As Rectangle, ByVal isClipRegionEnabled As Boolean, ByVal PointerCapImage As String, _
-            ByVal PointerLineData As String, ByVal IsAnticlockWise As Boolean, ByVal BrowserStyleCss As String)
+            ByVal PointerLineData As String, ByVal IsAnticlockWise As Boolean, ByVal notes As String)
 
         Me.GaugeName = GaugeName
-        SetDirection(LogReference)
-        SetLogReference(BrowserStyleCss)
+        SetLogReference(LogReference)
+        SetNotes(notes)
         'Geometry
         _centerX = centerX
         _centerY = centerY
@@ -55,8 +55,8 @@ Friend NotInheritable Class NeedleGauge
         ' 50 gives origin (50,50) and size 100.
         _originX = CInt(centerX - radius)
         _originY = CInt(centerY - radius)
-        _diameter = CInt(2.0F * radius)
-        _boundsDiameter = _diameter
+        _width = CInt(2.0F * radius)
+        _height = _width
 
         'Let everyone know
         SetRedrawNeeded(False)
@@ -109,7 +109,7 @@ Friend NotInheritable Class NeedleGauge
         values(17) = IsAnticlockWise
         values(18) = String.Empty
         values(19) = String.Empty
-        values(20) = ParseHelpers.EncodeNewlines(GetLogReference())
+        values(20) = ParseHelpers.EncodeNewlines(GetNotes())
         Return String.Join(StringResolver.Resolve(-858190943), values)
 
     End Function

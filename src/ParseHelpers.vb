@@ -31,26 +31,21 @@ Friend Module ParseHelpers
         Left
     End Enum
 
-    ''' <summary>Thousands is the name PointerGauge reads for the unit SetDirection sets as Kilo.</summary>
+    ''' <summary>The unit that SetLogReference reads from a gauge's log reference.</summary>
     Friend Enum ValueUnit
         None
         Milli
         Kilo
         Mega
-        Thousands = Kilo
     End Enum
 
     ''' <summary>
-    ''' The three PeakOptions choices ("No", "Yes", "Current Value"), under the names that
-    ''' LabelledGauge and SliderGauge each use for them.
+    ''' The three PeakOptions choices: "No", "Yes" and "Current Value".
     ''' </summary>
     Friend Enum PeakMode
         None
         Show
         CurrentValue
-        Hidden = None
-        UnderPeak = Show
-        BelowPeak = CurrentValue
     End Enum
 
     Friend Structure ParsedSetting

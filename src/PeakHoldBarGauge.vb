@@ -17,12 +17,12 @@ Friend NotInheritable Class PeakHoldBarGauge
 	Private pixelStepSize As Integer
 	Private barImageFilename As String
 
-	Private Sub New(ByVal name As String, ByVal _logReference As String, ByVal _barImage As String, ByVal rect As RectangleF, ByVal _valStart As Double, ByVal _valEnd As Double, ByVal _showDirection As ParseHelpers.ArrowDirection, ByVal _showPeakHold As Boolean, ByVal _barPenColor As String, ByVal _barPenWidth As Integer, ByVal _peakHoldMS As Double, ByVal _pixelStep As Integer, ByVal constraints As String)
+	Private Sub New(ByVal name As String, ByVal _logReference As String, ByVal _barImage As String, ByVal rect As RectangleF, ByVal _valStart As Double, ByVal _valEnd As Double, ByVal _showDirection As ParseHelpers.ArrowDirection, ByVal _showPeakHold As Boolean, ByVal _barPenColor As String, ByVal _barPenWidth As Integer, ByVal _peakHoldMS As Double, ByVal _pixelStep As Integer, ByVal notes As String)
 		GaugeName = name
 		' Setting BarImage loads the bitmap from Program.ImageFolder. An empty name or a missing
 		' file leaves it Nothing, and then DrawGauge draws nothing.
-		SetDirection(_logReference)
-		SetLogReference(constraints)
+		SetLogReference(_logReference)
+		SetNotes(notes)
 		BarImage = _barImage
 		rectBar = rect
 		showDirectionBar = _showDirection
@@ -45,8 +45,8 @@ Friend NotInheritable Class PeakHoldBarGauge
 		' position and size.
 		_originX = CInt(rect.Left)
 		_originY = CInt(rect.Top)
-		_diameter = CInt(rect.Width)
-		_boundsDiameter = CInt(rect.Height)
+		_width = CInt(rect.Width)
+		_height = CInt(rect.Height)
 		SetRedrawNeeded(False)
 	End Sub
 
@@ -87,11 +87,11 @@ Friend NotInheritable Class PeakHoldBarGauge
 	<ComponentModel.Description("Is the LogReference field as per your data.xml")> _
 	Public Property LogReference() As String
 		Get
-			Return GetDirectionName()
+			Return GetLogReference()
 		End Get
 		Set(ByVal value As String)
-			If GetDirectionName() <> value Then
-				SetDirection(value)
+			If GetLogReference() <> value Then
+				SetLogReference(value)
 				SetRedrawNeeded(True)
 			End If
 		End Set
@@ -126,13 +126,13 @@ Friend NotInheritable Class PeakHoldBarGauge
 	<ComponentModel.Description("Size of the gauge")> _
 	Public Property GaugeSize() As Size
 		Get
-			Return New Size(_diameter, _boundsDiameter)
+			Return New Size(_width, _height)
 		End Get
 		Set(ByVal value As Size)
 			rectBar.Width = value.Width
 			rectBar.Height = value.Height
-			_diameter = value.Width
-			_boundsDiameter = value.Height
+			_width = value.Width
+			_height = value.Height
 			SetRedrawNeeded(True)
 		End Set
 	End Property
@@ -353,7 +353,7 @@ Friend NotInheritable Class PeakHoldBarGauge
 		parts(14) = PeakHoldMS.ToString()
 		parts(15) = PixelStep.ToString()
 		' Newlines in this value are encoded so the gauge stays on one text line.
-		parts(16) = ParseHelpers.EncodeNewlines(GetLogReference())
+		parts(16) = ParseHelpers.EncodeNewlines(GetNotes())
 		Return String.Join(StringResolver.Resolve(-858190943), parts)
 	End Function
 
@@ -375,7 +375,7 @@ Friend NotInheritable Class PeakHoldBarGauge
 			If peakHoldShowLine Then
 				' peakFraction is computed only when the line is shown. Otherwise it stays 0 and
 				' is not used.
-				peakFraction = (_secondaryValue - valueStart) / (valueEnd - valueStart)
+				peakFraction = (_peakValue - valueStart) / (valueEnd - valueStart)
 			End If
 			attributes = New Imaging.ImageAttributes()
 			' Pure red pixels in the bar image are drawn transparent.
@@ -395,7 +395,7 @@ Friend NotInheritable Class PeakHoldBarGauge
 					' are not confined to the bar's fill.
 					g.SetClip(New Rectangle(0, 0, 480, 272))
 					' A peak value of zero or less draws no line.
-					If peakHoldShowLine AndAlso _secondaryValue > 0 Then
+					If peakHoldShowLine AndAlso _peakValue > 0 Then
 						g.DrawLine(barPen, New PointF(rectBar.X, CSng(rectBar.Y + barImageBitmap.Height * (1.0 - peakFraction))), New PointF(rectBar.X + barImageBitmap.Width, CSng(rectBar.Y + barImageBitmap.Height * (1.0 - peakFraction))))
 					End If
 				Case ParseHelpers.ArrowDirection.Down
@@ -403,7 +403,7 @@ Friend NotInheritable Class PeakHoldBarGauge
 					g.SetClip(New Rectangle(CInt(rectBar.X), CInt(rectBar.Y), barImageBitmap.Width, CInt(barImageBitmap.Height * fraction)))
 					g.DrawImage(barImageBitmap, New Rectangle(CInt(rectBar.X), CInt(rectBar.Y), barImageBitmap.Width, barImageBitmap.Height), 0, 0, barImageBitmap.Width, barImageBitmap.Height, GraphicsUnit.Pixel, attributes)
 					g.SetClip(New Rectangle(0, 0, 480, 272))
-					If peakHoldShowLine AndAlso _secondaryValue > 0 Then
+					If peakHoldShowLine AndAlso _peakValue > 0 Then
 						g.DrawLine(barPen, New PointF(rectBar.X, CSng(rectBar.Y + barImageBitmap.Height * peakFraction)), New PointF(rectBar.X + barImageBitmap.Width, CSng(rectBar.Y + barImageBitmap.Height * peakFraction)))
 					End If
 				Case ParseHelpers.ArrowDirection.Left
@@ -411,14 +411,14 @@ Friend NotInheritable Class PeakHoldBarGauge
 					g.SetClip(New Rectangle(CInt(rectBar.X + barImageBitmap.Width * (1.0 - fraction)), CInt(rectBar.Y), CInt(barImageBitmap.Width * fraction), barImageBitmap.Height))
 					g.DrawImage(barImageBitmap, New Rectangle(CInt(rectBar.X), CInt(rectBar.Y), barImageBitmap.Width, barImageBitmap.Height), 0, 0, barImageBitmap.Width, barImageBitmap.Height, GraphicsUnit.Pixel, attributes)
 					g.SetClip(New Rectangle(0, 0, 480, 272))
-					If peakHoldShowLine AndAlso _secondaryValue > 0 Then
+					If peakHoldShowLine AndAlso _peakValue > 0 Then
 						g.DrawLine(barPen, New PointF(CSng(rectBar.X + barImageBitmap.Width * (1.0 - peakFraction)), rectBar.Y), New PointF(CSng(rectBar.X + barImageBitmap.Width * (1.0 - peakFraction)), rectBar.Y + barImageBitmap.Height))
 					End If
 				Case ParseHelpers.ArrowDirection.Right
 					g.SetClip(New Rectangle(CInt(rectBar.X), CInt(rectBar.Y), CInt(barImageBitmap.Width * fraction), barImageBitmap.Height))
 					g.DrawImage(barImageBitmap, New Rectangle(CInt(rectBar.X), CInt(rectBar.Y), barImageBitmap.Width, barImageBitmap.Height), 0, 0, barImageBitmap.Width, barImageBitmap.Height, GraphicsUnit.Pixel, attributes)
 					g.SetClip(New Rectangle(0, 0, 480, 272))
-					If peakHoldShowLine AndAlso _secondaryValue > 0 Then
+					If peakHoldShowLine AndAlso _peakValue > 0 Then
 						g.DrawLine(barPen, New PointF(CSng(rectBar.X + barImageBitmap.Width * peakFraction), rectBar.Y), New PointF(CSng(rectBar.X + barImageBitmap.Width * peakFraction), rectBar.Y + barImageBitmap.Height))
 					End If
 			End Select
@@ -438,8 +438,8 @@ Friend NotInheritable Class PeakHoldBarGauge
 		MyBase.Offset(x, y, width, height)
 		rectBar.X = _originX
 		rectBar.Y = _originY
-		rectBar.Width = _diameter
-		rectBar.Height = _boundsDiameter
+		rectBar.Width = _width
+		rectBar.Height = _height
 	End Sub
 #End Region
 

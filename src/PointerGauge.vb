@@ -12,7 +12,7 @@ Imports System.ComponentModel.design
 
 ''' <summary>
 ''' Base for round gauges placed by centre and radius. It keeps the inherited square bounds
-''' (_originX, _originY, _diameter, _boundsDiameter) in step with them.
+''' (_originX, _originY, _width, _height) in step with them.
 ''' </summary>
 MustInherit Class PointerGauge
     Inherits GaugeBase
@@ -35,16 +35,16 @@ MustInherit Class PointerGauge
     End Sub
 
     Public Overrides Function GetMinimumValue() As Double
-        ' With the thousands unit the range is held scaled down: a start of 2.5 reports a minimum
+        ' With the kilo unit the range is held scaled down: a start of 2.5 reports a minimum
         ' of 2500.
-        If _valueUnit = ParseHelpers.ValueUnit.Thousands Then
+        If _valueUnit = ParseHelpers.ValueUnit.Kilo Then
             Return GaugeValueStart * 1000.0
         End If
         Return GaugeValueStart
     End Function
 
     Public Overrides Function GetMaximumValue() As Double
-        If _valueUnit = ParseHelpers.ValueUnit.Thousands Then
+        If _valueUnit = ParseHelpers.ValueUnit.Kilo Then
             Return GaugeValueEnd * 1000.0
         End If
         Return GaugeValueEnd
@@ -56,12 +56,12 @@ MustInherit Class PointerGauge
     <Description("Is the LogReference field as per your data.xml")> _
     Public Property LogReference() As String
         Get
-            ' Kept in the base class direction slot, not through SetLogReference.
-            Return GetDirectionName()
+            ' Kept in the base class log reference slot, apart from the notes.
+            Return GetLogReference()
         End Get
         Set(ByVal value As String)
-            If GetDirectionName() <> value Then
-                SetDirection(value)
+            If GetLogReference() <> value Then
+                SetLogReference(value)
                 SetRedrawNeeded(True)
             End If
         End Set
@@ -80,8 +80,8 @@ MustInherit Class PointerGauge
                 _radius = value
                 _originX = CInt(_centerX - _radius)
                 _originY = CInt(_centerY - _radius)
-                _diameter = CInt(_radius * 2.0F)
-                _boundsDiameter = CInt(_radius * 2.0F)
+                _width = CInt(_radius * 2.0F)
+                _height = CInt(_radius * 2.0F)
                 SetRedrawNeeded(True)
             End If
         End Set
@@ -302,7 +302,7 @@ MustInherit Class PointerGauge
         MyBase.Offset(newLeft, newTop, newWidth, newHeight)
         ' The radius is half the smaller side, so a non-square resize still yields a circle that
         ' fits: 80 by 60 gives radius 30 and a centre 30 in from the origin.
-        _radius = CSng(If(_diameter < _boundsDiameter, _diameter, _boundsDiameter) / 2)
+        _radius = CSng(If(_width < _height, _width, _height) / 2)
         _centerX = CInt(_originX + _radius)
         _centerY = CInt(_originY + _radius)
     End Sub

@@ -62,7 +62,7 @@ Friend NotInheritable Class SliderGauge
         PeakValueFontSize = ParseHelpers.ParseInteger(rowstring(21))
         PeakValueAlignment = [Enum].Parse(GetType(StringAlignment), rowstring(22))
         DecimalPlaces = ParseHelpers.ParseInteger(rowstring(23))
-        SetLogReference(ParseHelpers.DecodeNewlines(rowstring(24)))
+        SetNotes(ParseHelpers.DecodeNewlines(rowstring(24)))
         ' Nothing else sets the text colours, so the text is drawn white as TriggerGauge draws its
         ' value.
         _labelFontColor = Color.White
@@ -80,13 +80,13 @@ Friend NotInheritable Class SliderGauge
     <Description("Is the LogReference field as per your data.xml")> _
     Public Property LogReference As String
         Get
-            ' Stored through the base direction slot. GetLogReference holds a separate value,
+            ' Stored in the base class log reference slot. The notes are a separate value,
             ' which is written as the last field of the log line.
-            Return GetDirectionName()
+            Return GetLogReference()
         End Get
         Set(ByVal Value As String)
-            If GetDirectionName() <> Value Then
-                SetDirection(Value)
+            If GetLogReference() <> Value Then
+                SetLogReference(Value)
                 SetRedrawNeeded(True)
             End If
         End Set
@@ -96,9 +96,9 @@ Friend NotInheritable Class SliderGauge
     <DisplayName("Gauge Size")> _
     Public Property GaugeSize As Size
         Get
-            ' The getter reads _diameter/_boundsDiameter, so the setter must keep those and
+            ' The getter reads _width/_height, so the setter must keep those and
             ' _gaugePosition in step.
-            Dim ret As New Size(_diameter, _boundsDiameter)
+            Dim ret As New Size(_width, _height)
             Return ret
         End Get
         Set(ByVal Value As Size)
@@ -106,8 +106,8 @@ Friend NotInheritable Class SliderGauge
             ' offsets, so it must track the size and origin fields.
             _gaugePosition.Width = Value.Width
             _gaugePosition.Height = Value.Height
-            _diameter = Value.Width
-            _boundsDiameter = Value.Height
+            _width = Value.Width
+            _height = Value.Height
 
             SetRedrawNeeded(True)
         End Set
@@ -213,12 +213,12 @@ Friend NotInheritable Class SliderGauge
                 _sliderBitmap?.Dispose()
                 If File.Exists(Program.ImageFolder & "\" & _sliderImage) Then
                     _sliderBitmap = New Bitmap(Path.Combine(Program.ImageFolder, _sliderImage))
-                    _diameter = _sliderBitmap.Width
-                    _boundsDiameter = _sliderBitmap.Height
+                    _width = _sliderBitmap.Width
+                    _height = _sliderBitmap.Height
                 Else
                     _sliderBitmap = Nothing
-                    _diameter = 100
-                    _boundsDiameter = 50
+                    _width = 100
+                    _height = 50
                 End If
                 SetRedrawNeeded(True)
             End If
@@ -359,7 +359,7 @@ Friend NotInheritable Class SliderGauge
         Set(ByVal Value As String)
             Dim peakOption As ParseHelpers.PeakMode
             ' Enabled is updated even when the mode is unchanged. Unrecognized text counts as
-            ' Hidden.
+            ' None.
             Select Case Value
                 Case "Yes"
                     _peak.Enabled = True
@@ -369,7 +369,7 @@ Friend NotInheritable Class SliderGauge
                     peakOption = ParseHelpers.PeakMode.CurrentValue
                 Case Else
                     _peak.Enabled = False
-                    peakOption = ParseHelpers.PeakMode.Hidden
+                    peakOption = ParseHelpers.PeakMode.None
             End Select
 
             If peakOption <> _peak.Mode Then
@@ -462,7 +462,7 @@ Friend NotInheritable Class SliderGauge
         values(22) = PeakValueAlignment.ToString()
         values(23) = DecimalPlaces.ToString()
         ' Newlines are encoded so the record stays on a single line.
-        values(24) = ParseHelpers.EncodeNewlines(GetLogReference())
+        values(24) = ParseHelpers.EncodeNewlines(GetNotes())
         Return String.Join(StringResolver.Resolve(-858190943), values)
     End Function
 
@@ -485,11 +485,11 @@ Friend NotInheritable Class SliderGauge
             ' Pure red (255,0,0) is the transparency key for all gauge images.
             attr.SetColorKey(Color.FromArgb(255, 0, 0), Color.FromArgb(255, 0, 0))
 
-            destRect = New Rectangle(_originX, _originY, _diameter, _boundsDiameter)
+            destRect = New Rectangle(_originX, _originY, _width, _height)
 
             ' The source rectangle uses the gauge size, so the image is drawn 1:1 only while the
             ' size matches the bitmap, as set when the image loads.
-            g.DrawImage(_sliderBitmap, destRect, 0, 0, _diameter, _boundsDiameter, GraphicsUnit.Pixel, attr)
+            g.DrawImage(_sliderBitmap, destRect, 0, 0, _width, _height, GraphicsUnit.Pixel, attr)
             attr.Dispose()
         End If
 
@@ -505,22 +505,22 @@ Friend NotInheritable Class SliderGauge
                 Case ParseHelpers.ArrowDirection.Right
                     ' An equal min and max would divide by zero. The icon is pinned at the origin
                     ' instead.
-                    iconX = CInt(_originX + If(MaxValue = MinValue, 0, ((_diameter - _sliderIconBitmap.Width) * (_currentValue - MinValue) / (MaxValue - MinValue))))
-                    iconY = CInt(_originY + (_boundsDiameter - _sliderIconBitmap.Height) / 2)
+                    iconX = CInt(_originX + If(MaxValue = MinValue, 0, ((_width - _sliderIconBitmap.Width) * (_currentValue - MinValue) / (MaxValue - MinValue))))
+                    iconY = CInt(_originY + (_height - _sliderIconBitmap.Height) / 2)
 
                 Case ParseHelpers.ArrowDirection.Left
                     ' Left and Up invert the ratio, so MinValue puts the icon at the far right or
                     ' bottom end.
-                    iconX = CInt(_originX + If(MaxValue = MinValue, 0, (_diameter - _sliderIconBitmap.Width - (_diameter - _sliderIconBitmap.Width) * (_currentValue - MinValue) / (MaxValue - MinValue))))
-                    iconY = CInt(_originY + (_boundsDiameter - _sliderIconBitmap.Height) / 2)
+                    iconX = CInt(_originX + If(MaxValue = MinValue, 0, (_width - _sliderIconBitmap.Width - (_width - _sliderIconBitmap.Width) * (_currentValue - MinValue) / (MaxValue - MinValue))))
+                    iconY = CInt(_originY + (_height - _sliderIconBitmap.Height) / 2)
 
                 Case ParseHelpers.ArrowDirection.Down
-                    iconX = CInt(_originX + (_diameter - _sliderIconBitmap.Width) / 2)
-                    iconY = CInt(_originY + If(MaxValue = MinValue, 0, ((_boundsDiameter - _sliderIconBitmap.Height) * (_currentValue - MinValue) / (MaxValue - MinValue))))
+                    iconX = CInt(_originX + (_width - _sliderIconBitmap.Width) / 2)
+                    iconY = CInt(_originY + If(MaxValue = MinValue, 0, ((_height - _sliderIconBitmap.Height) * (_currentValue - MinValue) / (MaxValue - MinValue))))
 
                 Case ParseHelpers.ArrowDirection.Up
-                    iconX = CInt(_originX + (_diameter - _sliderIconBitmap.Width) / 2)
-                    iconY = CInt(_originY + If(MaxValue = MinValue, 0, (_boundsDiameter - _sliderIconBitmap.Height - (_boundsDiameter - _sliderIconBitmap.Height) * (_currentValue - MinValue) / (MaxValue - MinValue))))
+                    iconX = CInt(_originX + (_width - _sliderIconBitmap.Width) / 2)
+                    iconY = CInt(_originY + If(MaxValue = MinValue, 0, (_height - _sliderIconBitmap.Height - (_height - _sliderIconBitmap.Height) * (_currentValue - MinValue) / (MaxValue - MinValue))))
             End Select
 
             Dim attr As New ImageAttributes()
@@ -537,16 +537,16 @@ Friend NotInheritable Class SliderGauge
             DrawText(g, _labelName, _labelPosition, _labelFontSize, _labelFontColor, 600, StringAlignment.Near)
         End If
 
-        ' The peak readout shows _secondaryValue, not _currentValue.
+        ' The peak readout shows _peakValue, not _currentValue.
         If _peak.Enabled Then
             If DecimalPlaces = 0 Then
-                DrawText(g, CStr(Math.Round(_secondaryValue, DecimalPlaces)), _PeakMainHTMLPosition, _peakValueFontSize, _PeakValueFontColor, 600, _peakValueAlignment)
+                DrawText(g, CStr(Math.Round(_peakValue, DecimalPlaces)), _PeakMainHTMLPosition, _peakValueFontSize, _PeakValueFontColor, 600, _peakValueAlignment)
             ElseIf DecimalPlaces = 1 Then
-                DrawText(g, Math.Round(_secondaryValue, DecimalPlaces).ToString("0.0"), _PeakMainHTMLPosition, _peakValueFontSize, _PeakValueFontColor, 600, _peakValueAlignment)
+                DrawText(g, Math.Round(_peakValue, DecimalPlaces).ToString("0.0"), _PeakMainHTMLPosition, _peakValueFontSize, _PeakValueFontColor, 600, _peakValueAlignment)
             ElseIf DecimalPlaces = 2 Then
-                DrawText(g, Math.Round(_secondaryValue, DecimalPlaces).ToString("0.00"), _PeakMainHTMLPosition, _peakValueFontSize, _PeakValueFontColor, 600, _peakValueAlignment)
+                DrawText(g, Math.Round(_peakValue, DecimalPlaces).ToString("0.00"), _PeakMainHTMLPosition, _peakValueFontSize, _PeakValueFontColor, 600, _peakValueAlignment)
             Else
-                DrawText(g, Math.Round(_secondaryValue, DecimalPlaces).ToString("F" & DecimalPlaces.ToString()), _PeakMainHTMLPosition, _peakValueFontSize, _PeakValueFontColor, 600, _peakValueAlignment)
+                DrawText(g, Math.Round(_peakValue, DecimalPlaces).ToString("F" & DecimalPlaces.ToString()), _PeakMainHTMLPosition, _peakValueFontSize, _PeakValueFontColor, 600, _peakValueAlignment)
             End If
         End If
 
@@ -598,8 +598,8 @@ Friend NotInheritable Class SliderGauge
         _gaugePosition.X = _originX
         _gaugePosition.Y = _originY
 
-        _gaugePosition.Width = _diameter
-        _gaugePosition.Height = _boundsDiameter
+        _gaugePosition.Width = _width
+        _gaugePosition.Height = _height
         _PeakMainHTMLPosition.X = _gaugePosition.X + peakMainPositionOffsetX
         _PeakMainHTMLPosition.Y = _gaugePosition.Y + peakMainPositionOffsetY
 

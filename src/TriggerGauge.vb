@@ -23,22 +23,22 @@ NotInheritable Class TriggerGauge
     ''' <summary>
     ''' TriggerImage is set first because its setter sizes the bounds from the bitmap.
     ''' </summary>
-    Private Sub New(ByVal sName As String, ByVal sImage As String, ByVal x As Integer, ByVal y As Integer, ByVal rule As String, ByVal showValue As Boolean, ByVal valueItemName As String, ByVal valueX As Integer, ByVal valueY As Integer, ByVal fontSize As Integer, ByVal sLogReference As String)
+    Private Sub New(ByVal sName As String, ByVal sImage As String, ByVal x As Integer, ByVal y As Integer, ByVal rule As String, ByVal showValue As Boolean, ByVal valueItemName As String, ByVal valueX As Integer, ByVal valueY As Integer, ByVal fontSize As Integer, ByVal sNotes As String)
         GaugeName = sName
-        SetLogReference(sLogReference)
+        SetNotes(sNotes)
         TriggerImage = sImage
         ' An empty name compares equal to the unset Nothing, so the setter returns early and the
         ' 50 by 50 default has to be set here.
         If _triggerImage Is Nothing Then
-            _diameter = 50
-            _boundsDiameter = 50
+            _width = 50
+            _height = 50
         End If
         _imageX = x
         _imageY = y
         _triggerRule = rule
         _showValue = showValue
-        ' The value data item lives in the base class direction slot.
-        SetDirection(valueItemName)
+        ' The value data item lives in the base class log reference slot.
+        SetLogReference(valueItemName)
         _valueX = valueX
         _valueY = valueY
         _valueFontSize = fontSize
@@ -115,11 +115,11 @@ NotInheritable Class TriggerGauge
     <DisplayName("Value Data Item")> _
     Public Property ValueItem() As String
         Get
-            Return GetDirectionName()
+            Return GetLogReference()
         End Get
         Set(ByVal value As String)
-            If GetDirectionName() <> value Then
-                SetDirection(value)
+            If GetLogReference() <> value Then
+                SetLogReference(value)
                 SetRedrawNeeded(True)
             End If
         End Set
@@ -184,12 +184,12 @@ NotInheritable Class TriggerGauge
                 _triggerImage?.Dispose()
                 If File.Exists(ImageFolder & "\" & _triggerImageFile) Then
                     _triggerImage = New Bitmap(Path.Combine(ImageFolder, _triggerImageFile))
-                    _diameter = _triggerImage.Width
-                    _boundsDiameter = _triggerImage.Height
+                    _width = _triggerImage.Width
+                    _height = _triggerImage.Height
                 Else
                     _triggerImage = Nothing
-                    _diameter = 50
-                    _boundsDiameter = 50
+                    _width = 50
+                    _height = 50
                 End If
                 SetRedrawNeeded(True)
             End If
@@ -207,11 +207,11 @@ NotInheritable Class TriggerGauge
         parts(4) = GaugePosition.Y.ToString()
         parts(5) = TriggerRule
         parts(6) = ShowTriggerValue
-        parts(7) = GetDirectionName()
+        parts(7) = GetLogReference()
         parts(8) = ValuePosition.X.ToString()
         parts(9) = ValuePosition.Y.ToString()
         parts(10) = ValFontSize.ToString()
-        parts(11) = ParseHelpers.EncodeNewlines(GetLogReference())
+        parts(11) = ParseHelpers.EncodeNewlines(GetNotes())
         Return String.Join(",", parts)
     End Function
 

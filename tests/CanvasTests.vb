@@ -43,7 +43,7 @@ Public Class CanvasTests
         Try
             MouseDown(canvas, 110, 10)
             MouseUp(canvas, 110, 10)
-            Assert.True(canvas.Gauges(1)._isLocked)
+            Assert.True(canvas.Gauges(1)._isSelected)
             Assert.True(PressKey(canvas, Keys.Tab))
             Assert.True(PressKey(canvas, Keys.Tab))
             Assert.True(PressKey(canvas, Keys.Tab Or Keys.Shift))
@@ -51,7 +51,7 @@ Public Class CanvasTests
             Assert.Equal("B C A", String.Join(" ", deselected))
             ' A press on empty canvas deselects.
             MouseDown(canvas, 400, 200)
-            Assert.False(canvas.Gauges.Any(Function(g) g._isLocked))
+            Assert.False(canvas.Gauges.Any(Function(g) g._isSelected))
             Assert.False(PressKey(canvas, Keys.Tab))
         Finally
             RemoveHandler GaugeCanvas.GaugeSelected, onSelected
@@ -63,7 +63,7 @@ Public Class CanvasTests
     Public Sub DragMovesAndEdgesResize()
         Dim canvas As GaugeCanvas = OpenCanvas(Trigger("A", 100, 100))
         Dim gauge As GaugeBase = canvas.Gauges(0)
-        Dim bounds As Func(Of Rectangle) = Function() New Rectangle(gauge._originX, gauge._originY, gauge._diameter, gauge._boundsDiameter)
+        Dim bounds As Func(Of Rectangle) = Function() New Rectangle(gauge._originX, gauge._originY, gauge._width, gauge._height)
         Drag(canvas, 120, 120, 10, 5)
         Assert.Equal(New Rectangle(110, 105, 50, 50), bounds())
         Assert.True(gauge.IsRedrawNeeded())
@@ -190,7 +190,7 @@ Public Class CanvasTests
         Assert.Equal(canvas.Gauges.Select(Function(g) g.ToLogLine()).ToArray(), saved.Skip(saved.Length - 2).ToArray())
         Dim moved As GaugeBase = Build(saved(saved.Length - 2))
         Assert.Equal(New Point(5, 5), New Point(moved._originX, moved._originY))
-        Assert.Equal("two" & vbCrLf & "lines", Build(saved(saved.Length - 1)).GetLogReference())
+        Assert.Equal("two" & vbCrLf & "lines", Build(saved(saved.Length - 1)).GetNotes())
     End Sub
 
 End Class

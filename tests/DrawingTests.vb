@@ -74,7 +74,7 @@ Public Class DrawingTests
         WritePicture("bar.png", 30, 200, Color.Blue)
         ' At (400,40), 0 to 100, a red peak line two pixels wide.
         Dim bar As PeakHoldBarGauge = Build(LineWith(7, 3, "bar.png", 11, "Yes"))
-        bar._secondaryValue = 80
+        bar._peakValue = 80
         Dim up As Bitmap = DrawAt(bar, 50)
         Assert.Equal(Color.Blue.ToArgb(), up.GetPixel(410, 200).ToArgb())
         Assert.False(Lit(up, 410, 100))
@@ -106,7 +106,7 @@ Public Class DrawingTests
         Assert.Equal(Color.Lime.ToArgb(), DrawAt(slider, 25).GetPixel(140 + 135 + 10, 210).ToArgb())
         ' The peak reading with three decimals is one digit wider than with two.
         Dim peak As SliderGauge = Build(LineWith(6, 18, "Current Value"))
-        peak._secondaryValue = 1.5
+        peak._peakValue = 1.5
         peak.DecimalPlaces = 2
         Dim twoPlaces As Integer = RightEdge(Draw(peak))
         peak.DecimalPlaces = 3
@@ -130,7 +130,7 @@ Public Class DrawingTests
         canvas.Gauges.Add(Build(LineWith(8, 2, "warn.png", 5, "SPEED 5")))
         canvas.Gauges.Add(Build(DefaultLine(4)))
         Dim trigger As GaugeBase = canvas.Gauges(0)
-        Assert.Equal(New Size(20, 30), New Size(trigger._diameter, trigger._boundsDiameter))
+        Assert.Equal(New Size(20, 30), New Size(trigger._width, trigger._height))
         canvas.BuildNameIndex()
         Assert.Equal(0, LitCount(Draw(trigger), New Rectangle(420, 220, 20, 30)))
     End Sub

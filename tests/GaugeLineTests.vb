@@ -12,7 +12,7 @@ Public Class GaugeLineTests
             Assert.Equal(DefaultFields(n)(1), gauge.GaugeName)
             Assert.False(gauge.IsRedrawNeeded())
             ' Every default gauge lies inside the 480x272 background.
-            Assert.True(New Rectangle(0, 0, 480, 272).Contains(New Rectangle(gauge._originX, gauge._originY, gauge._diameter, gauge._boundsDiameter)), gauge.GaugeName)
+            Assert.True(New Rectangle(0, 0, 480, 272).Contains(New Rectangle(gauge._originX, gauge._originY, gauge._width, gauge._height)), gauge.GaugeName)
         Next
     End Sub
 
@@ -41,13 +41,13 @@ Public Class GaugeLineTests
         Assert.Equal("RPM", needle.LogReference)
         Assert.Equal(New Point(101, 102), needle.Location)
         Assert.Equal(50.0F, needle.GaugeSize)
-        Assert.Equal(New Rectangle(51, 52, 100, 100), New Rectangle(needle._originX, needle._originY, needle._diameter, needle._boundsDiameter))
+        Assert.Equal(New Rectangle(51, 52, 100, 100), New Rectangle(needle._originX, needle._originY, needle._width, needle._height))
         Assert.Equal(-90.0F, needle.GaugeDegreesStart)
         Assert.Equal(180.0F, needle.GaugeDegreesRotate)
         Assert.Equal(2.0, needle.GaugeValueStart)
         Assert.Equal(8.0, needle.GaugeValueEnd)
         Assert.Equal(New Rectangle(1, 2, 3, 4), needle.ClipRegionRectangle)
-        Assert.Equal("a" & vbCrLf & "b", needle.GetLogReference())
+        Assert.Equal("a" & vbCrLf & "b", needle.GetNotes())
 
         Dim arc As ImageArcGauge = Build(LineWith(3, 5, "60", 6, "40", 7, "10", 8, "90", 9, "-5", 10, "5", 13, "5", 14, "6", 15, "7", 16, "8", 21, "n"))
         Assert.Equal(60.0F, arc.GaugeSize)
@@ -56,7 +56,7 @@ Public Class GaugeLineTests
         Assert.Equal(90.0F, arc.GaugeDegreesRotate)
         Assert.Equal(-5.0, arc.GaugeValueStart)
         Assert.Equal(New Rectangle(5, 6, 7, 8), arc.ClipRegionRectangle)
-        Assert.Equal("n", arc.GetLogReference())
+        Assert.Equal("n", arc.GetNotes())
 
         Dim label As LabelledGauge = Build(LineWith(4, 3, "150", 4, "60", 5, "90", 6, "45", 8, "Oil", 9, "3", 10, "4", 11, "15", 13, "psi",
                                                      14, "5", 15, "6", 16, "9", 17, "Far", 18, "30", 19, "2", 21, "7", 22, "8", 23, "11", 24, "Center", 25, "x"))
@@ -74,7 +74,7 @@ Public Class GaugeLineTests
         Assert.Equal(New Point(7, 8), label.PeakOffset)
         Assert.Equal(11, label.PeakValueFontSize)
         Assert.Equal(StringAlignment.Center, label.PeakValueAlignment)
-        Assert.Equal("x", label.GetLogReference())
+        Assert.Equal("x", label.GetNotes())
 
         Dim slider As SliderGauge = Build(LineWith(6, 3, "20", 4, "30", 5, "150", 6, "25", 7, "-10", 8, "10", 9, "2", 10, "Up", 13, "Yes", 14, "Boost",
                                                      15, "1", 16, "2", 17, "14", 18, "Current Value", 19, "3", 20, "4", 21, "16", 22, "Far", 23, "1", 24, "s"))
@@ -92,7 +92,7 @@ Public Class GaugeLineTests
         Assert.Equal(16, slider.PeakValueFontSize)
         Assert.Equal(StringAlignment.Far, slider.PeakValueAlignment)
         Assert.Equal(1, slider.DecimalPlaces)
-        Assert.Equal("s", slider.GetLogReference())
+        Assert.Equal("s", slider.GetNotes())
 
         Dim bar As PeakHoldBarGauge = Build(LineWith(7, 4, "5", 5, "6", 6, "7", 7, "8", 8, "-1", 9, "1", 10, "Left", 11, "Yes",
                                                        12, "10", 13, "20", 14, "30", 15, "3", 16, "250", 17, "4", 18, "b"))
@@ -105,13 +105,13 @@ Public Class GaugeLineTests
         Assert.Equal(3, bar.PenWidth)
         Assert.Equal(250, bar.PeakHoldMS)
         Assert.Equal(4, bar.PixelStep)
-        Assert.Equal("b", bar.GetLogReference())
+        Assert.Equal("b", bar.GetNotes())
 
         Dim pushButton As ButtonGauge2 = Build(LineWith(1, 3, "page.eptz", 4, "1", 5, "2", 6, "3", 7, "4", 8, "5", 9, "6", 10, "p"))
         Assert.Equal("page.eptz", pushButton.TemplateFileName)
         Assert.Equal(New Rectangle(1, 2, 3, 4), pushButton.ClickArea)
         Assert.Equal(New Point(5, 6), pushButton.LabelPosition)
-        Assert.Equal("p", pushButton.GetLogReference())
+        Assert.Equal("p", pushButton.GetNotes())
     End Sub
 
     <Fact>
@@ -126,7 +126,7 @@ Public Class GaugeLineTests
         Dim gauge As LabelledGauge = GaugeFactory.Create(shortLine.ToArray())
         Assert.IsType(Of ExtendedGaugeRecord)(gauge)
         Assert.Equal("Water", gauge.LabelName)
-        Assert.Equal("kept", gauge.GetLogReference())
+        Assert.Equal("kept", gauge.GetNotes())
         Assert.Equal(ParseHelpers.PeakMode.None, CType(GetType(LabelledGauge).GetField("_peakSetting", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(gauge), ParseHelpers.ParsedSetting).Mode)
         Assert.False(gauge.IsRedrawNeeded())
     End Sub

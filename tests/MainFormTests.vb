@@ -89,8 +89,8 @@ Public Class MainFormTests
         ' The combo selects too.
         form.cboSelectGauge.SelectedItem = "A"
         Assert.Same(opened.Gauges(0), form.PropGrid.SelectedObject)
-        Assert.True(opened.Gauges(0)._isLocked)
-        Assert.False(b._isLocked)
+        Assert.True(opened.Gauges(0)._isSelected)
+        Assert.False(b._isSelected)
     End Sub
 
     <Fact>
@@ -126,7 +126,7 @@ Public Class MainFormTests
         Dim opened As GaugeCanvas = OpenFromList(Trigger("A", 0), Trigger("B", 100))
         MouseDown(opened, 10, 10)
         form.NotesTextBox.Text = "first" & vbCrLf & "second"
-        Assert.Equal("first" & vbCrLf & "second", opened.Gauges(0).GetLogReference())
+        Assert.Equal("first" & vbCrLf & "second", opened.Gauges(0).GetNotes())
         Assert.EndsWith(",first\nsecond", opened.Gauges(0).ToLogLine())
         MouseDown(opened, 110, 10)
         Assert.Equal(String.Empty, form.NotesTextBox.Text)
@@ -145,7 +145,7 @@ Public Class MainFormTests
         Assert.Equal(40.0, needle._currentValue)
         Assert.Equal(40, form.CurrentTrackBar.Value)
         form.txtPeakValue.Text = "30"
-        Assert.Equal(30.0, needle._secondaryValue)
+        Assert.Equal(30.0, needle._peakValue)
         form.TestAllCheckBox.Checked = True
         Try
             form.txtCurrentValue.Text = "25"
