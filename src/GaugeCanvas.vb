@@ -20,15 +20,15 @@ Friend NotInheritable Class GaugeCanvas
     Friend Shared Event GaugeAdded As AddedHandler
 
     Private _filename As String
-    Private _stringrep As String
-    Private _vehicle As String
+    Private _imageName As String
+    Private _header As String
     Private _background As Image
     Public Gauges As New List(Of GaugeBase)
     ''' <summary>
-    ''' While this holds a binding, the cursor shows a cross, and releasing the mouse applies it to
+    ''' While this holds a text layout, the cursor shows a cross, and releasing the mouse applies it to
     ''' the gauge with _isSelected.
     ''' </summary>
-    Private _copiedgauge As TextLayoutOptions
+    Private _copiedLayout As TextLayoutOptions
     ''' <summary>Set with every gauge's flag by SetAllModified, so it holds when no gauge is left.</summary>
     Private _allModified As Boolean
 
@@ -47,7 +47,7 @@ Friend NotInheritable Class GaugeCanvas
         ContextMenuStrip = menu
 
         _filename = filename
-        Dim determiningheader As Boolean = True
+        Dim readingHeader As Boolean = True
         Dim linenumber As Integer = 0
         ' linenumber counts every line, including skipped ones, so error messages point at the
         ' real line in the file.
@@ -82,8 +82,8 @@ Friend NotInheritable Class GaugeCanvas
                             Throw New Exception(StringResolver.Resolve(-858192957) & filename & StringResolver.Resolve(-858192936) & Program.ImageFolder & StringResolver.Resolve(-858191339) & strings(1).ToString)
                         End If
                         ' The header ends at the background entry. That entry is not added to
-                        ' _vehicle because SaveTo writes it again from GetImageName.
-                        determiningheader = False
+                        ' _header because SaveTo writes it again from GetImageName.
+                        readingHeader = False
                     Case Else
                         Try
                             Dim gauge As GaugeBase = GaugeFactory.Create(strings.ToArray)
@@ -100,8 +100,8 @@ Friend NotInheritable Class GaugeCanvas
             End If
             ' Everything before the background entry is kept verbatim, comment lines included, and
             ' written back unchanged by SaveTo.
-            If determiningheader Then
-                _vehicle &= line & Environment.NewLine
+            If readingHeader Then
+                _header &= line & Environment.NewLine
             End If
         Next
         ' Loading the picture is not a change of the file.
@@ -115,27 +115,27 @@ Friend NotInheritable Class GaugeCanvas
     End Function
     'background functions
     Public Function GetImageName() As String
-        Return _stringrep
+        Return _imageName
     End Function
-    Public Sub SetImageName(ByVal filestring As String)
-        _stringrep = filestring
+    Public Sub SetImageName(ByVal imageName As String)
+        _imageName = imageName
         Dim imagefile As String = ResolveImagePath()
         If Not String.IsNullOrEmpty(imagefile) Then
             _background?.Dispose()
-            Dim temppathfile As String = System.IO.Path.GetTempPath & StringResolver.Resolve(-858190544)
+            Dim tempFile As String = System.IO.Path.GetTempPath & StringResolver.Resolve(-858190544)
 
             ' The bitmap is loaded from a temp copy, read into memory, because a Bitmap built from
             ' a file keeps that file locked. So the original image stays free, and so does the
             ' temp file, which every canvas copies its picture to.
-            System.IO.File.Copy(imagefile, temppathfile, True)
+            System.IO.File.Copy(imagefile, tempFile, True)
 
-            _background = New Bitmap(New System.IO.MemoryStream(System.IO.File.ReadAllBytes(temppathfile)))
+            _background = New Bitmap(New System.IO.MemoryStream(System.IO.File.ReadAllBytes(tempFile)))
             ' The control takes the image's pixel size, so gauge coordinates are image
             ' coordinates.
             ClientSize = New Size(_background.Width, _background.Height)
             Size = New Size(_background.Width, _background.Height)
         Else
-            _stringrep = String.Empty
+            _imageName = String.Empty
             _background?.Dispose()
             _background = Nothing
         End If
@@ -148,11 +148,11 @@ Friend NotInheritable Class GaugeCanvas
     ''' </summary>
     Public Function ResolveImagePath() As String
 
-        If System.IO.File.Exists(Program.ImageFolder & StringResolver.Resolve(-858191339) & _stringrep) Then
-            Return Program.ImageFolder & StringResolver.Resolve(-858191339) & _stringrep
+        If System.IO.File.Exists(Program.ImageFolder & StringResolver.Resolve(-858191339) & _imageName) Then
+            Return Program.ImageFolder & StringResolver.Resolve(-858191339) & _imageName
         End If
-        If System.IO.File.Exists(System.IO.Path.Combine(Program.AppFolder, StringResolver.Resolve(-858190575)) & StringResolver.Resolve(-858191339) & _stringrep) Then
-            Return System.IO.Path.Combine(Program.AppFolder, StringResolver.Resolve(-858190575)) & StringResolver.Resolve(-858191339) & _stringrep
+        If System.IO.File.Exists(System.IO.Path.Combine(Program.AppFolder, StringResolver.Resolve(-858190575)) & StringResolver.Resolve(-858191339) & _imageName) Then
+            Return System.IO.Path.Combine(Program.AppFolder, StringResolver.Resolve(-858190575)) & StringResolver.Resolve(-858191339) & _imageName
         End If
         Return Nothing
     End Function
@@ -191,7 +191,7 @@ Friend NotInheritable Class GaugeCanvas
         Try
             ' Output order is header, background entry, blank line, then one line per gauge in
             ' list order, which preserves stacking.
-            filecontents = _vehicle & StringResolver.Resolve(-858190468) & GetImageName() & Environment.NewLine & Environment.NewLine
+            filecontents = _header & StringResolver.Resolve(-858190468) & GetImageName() & Environment.NewLine & Environment.NewLine
             For Each gauge As GaugeBase In Gauges
                 filecontents &= gauge.ToLogLine() & Environment.NewLine
             Next
@@ -206,8 +206,8 @@ Friend NotInheritable Class GaugeCanvas
     End Sub
 
     'gauge add/remove
-    Private Sub AddGauge(ByVal rep As String)
-        Dim gauge As GaugeBase = GaugeFactory.Create(rep.Split(","c))
+    Private Sub AddGauge(ByVal line As String)
+        Dim gauge As GaugeBase = GaugeFactory.Create(line.Split(","c))
         gauge.GaugeName = GenerateGaugeName(gauge.GaugeName)
         gauge.SetRedrawNeeded(True)
         Gauges.Add(gauge)
@@ -295,7 +295,7 @@ Friend NotInheritable Class GaugeCanvas
     'gauge mouse and gauge movement
     Protected Overrides Sub OnMouseMove(ByVal e As System.Windows.Forms.MouseEventArgs)
         MyBase.OnMouseMove(e)
-        Dim EffectedGauge As Boolean = False
+        Dim gaugeDragged As Boolean = False
         ' _isPressed is set only by OnMouseDown and cleared by OnMouseUp, so this branch runs only
         ' during a press. _lastMouseX/_lastMouseY hold the previous mouse position, making
         ' movex/movey the step since the last event.
@@ -365,13 +365,13 @@ Friend NotInheritable Class GaugeCanvas
                         gauge.Offset(0, 0, movex, movey)
                 End Select
                 Invalidate()
-                EffectedGauge = True
+                gaugeDragged = True
                 Exit For
             End If
         Next
         ' With no drag in progress, this tracks hover. HoverEntered/HoverLeft fire only when
         ' _isHovered actually changes.
-        If EffectedGauge = False Then
+        If gaugeDragged = False Then
             Dim ChangeCursor As Boolean = True
             For Each gauge As GaugeBase In Gauges
                 Dim rect As New Rectangle(gauge._originX, gauge._originY, gauge._width, gauge._height)
@@ -406,7 +406,7 @@ Friend NotInheritable Class GaugeCanvas
                 End If
             Next
             If ChangeCursor = True Then
-                If _copiedgauge Is Nothing Then
+                If _copiedLayout Is Nothing Then
                     Cursor = Cursors.Default
                 Else
                     Cursor = Cursors.Cross
@@ -420,8 +420,8 @@ Friend NotInheritable Class GaugeCanvas
         For Each gauge As GaugeBase In Gauges
             ' A held link source is applied on every release over the canvas, not only on a click
             ' on the target.
-            If gauge._isSelected And _copiedgauge IsNot Nothing Then
-                gauge.SetBinding(_copiedgauge)
+            If gauge._isSelected And _copiedLayout IsNot Nothing Then
+                gauge.SetTextLayout(_copiedLayout)
             End If
             If gauge._isPressed Then
                 gauge._isPressed = False
@@ -527,24 +527,24 @@ Friend NotInheritable Class GaugeCanvas
         Dim WM_SYSKEYDOWN As Integer = &H104
         If msg.Msg = WM_KEYDOWN Or msg.Msg = WM_SYSKEYDOWN Then
             If keyData = Keys.Tab Then
-                Return AugGaugeFocusTo(1)
+                Return MoveSelection(1)
             ElseIf keyData = (Keys.Tab Or Keys.Shift) Then
-                Return AugGaugeFocusTo(-1)
+                Return MoveSelection(-1)
             ElseIf keyData = Keys.Up Then
-                Return AugGaugeFocusMoveTo(0, -1)
+                Return MoveSelectedGauge(0, -1)
             ElseIf keyData = Keys.Down Then
-                Return AugGaugeFocusMoveTo(0, 1)
+                Return MoveSelectedGauge(0, 1)
             ElseIf keyData = Keys.Left Then
-                Return AugGaugeFocusMoveTo(-1, 0)
+                Return MoveSelectedGauge(-1, 0)
             ElseIf keyData = Keys.Right Then
-                Return AugGaugeFocusMoveTo(1, 0)
+                Return MoveSelectedGauge(1, 0)
             ElseIf keyData = Keys.Delete Then
                 Return DeleteSelected()
             End If
         End If
         Return MyBase.ProcessCmdKey(msg, keyData)
     End Function
-    Private Function AugGaugeFocusTo(ByVal movementvalue As Integer) As Boolean
+    Private Function MoveSelection(ByVal movementvalue As Integer) As Boolean
         For index As Integer = 0 To Gauges.Count - 1
             Dim gauge As GaugeBase = Gauges.Item(index)
             If gauge._isSelected Then
@@ -570,7 +570,7 @@ Friend NotInheritable Class GaugeCanvas
         Next
         Return False
     End Function
-    Private Function AugGaugeFocusMoveTo(ByVal x As Integer, ByVal y As Integer) As Boolean
+    Private Function MoveSelectedGauge(ByVal x As Integer, ByVal y As Integer) As Boolean
         For Each gauge As GaugeBase In Gauges
             If gauge._isSelected Then
                 gauge.Translate(x, y)
@@ -607,13 +607,13 @@ Friend NotInheritable Class GaugeCanvas
             If gauge._isSelected Then
                 ' The copy is made by writing the gauge out as a log line and parsing it back. It
                 ' is offset 10 pixels right and down so it does not hide the original.
-                Dim gauge2 As GaugeBase = GaugeFactory.Create(gauge.ToLogLine().Split(","c))
-                gauge2.Translate(10, 10)
-                gauge2.GaugeName = GenerateGaugeName(gauge2.GaugeName)
-                gauge2.SetRedrawNeeded(True)
-                Gauges.Add(gauge2)
+                Dim copy As GaugeBase = GaugeFactory.Create(gauge.ToLogLine().Split(","c))
+                copy.Translate(10, 10)
+                copy.GaugeName = GenerateGaugeName(copy.GaugeName)
+                copy.SetRedrawNeeded(True)
+                Gauges.Add(copy)
                 Invalidate()
-                RaiseEvent GaugeAdded(gauge2)
+                RaiseEvent GaugeAdded(copy)
             End If
         Next
 
@@ -623,58 +623,51 @@ Friend NotInheritable Class GaugeCanvas
     ''' "Arc7" gives "Arc8", "12" gives "13", and an empty name gives "1". All-digit names go
     ''' through TryParse, so the backward scan always stops on a non-digit.
     ''' </summary>
-    Private Function GenerateGaugeName(ByVal pname As String) As String
+    Private Function GenerateGaugeName(ByVal baseName As String) As String
         Dim intendedName As String = Nothing
-        Dim asis As String
-        Dim asnum As Integer
-        If String.IsNullOrEmpty(pname) Then
-            asis = String.Empty
-            asnum = 0
-        ElseIf Integer.TryParse(pname, asnum) Then
-            asis = String.Empty
+        Dim prefix As String
+        Dim number As Integer
+        If String.IsNullOrEmpty(baseName) Then
+            prefix = String.Empty
+            number = 0
+        ElseIf Integer.TryParse(baseName, number) Then
+            prefix = String.Empty
         Else
-            Dim i As Integer = pname.Length - 1
-            Do While Char.IsNumber(pname(i))
+            Dim i As Integer = baseName.Length - 1
+            Do While Char.IsNumber(baseName(i))
                 i -= 1
             Loop
-            If i = pname.Length - 1 Then
-                asis = pname
-                asnum = 1
+            If i = baseName.Length - 1 Then
+                prefix = baseName
+                number = 1
             Else
-                asis = pname.Substring(0, i + 1)
-                asnum = CInt(pname.Substring(i + 1))
+                prefix = baseName.Substring(0, i + 1)
+                number = CInt(baseName.Substring(i + 1))
             End If
         End If
         Do
-            asnum += 1
-            intendedName = asis & asnum.ToString
+            number += 1
+            intendedName = prefix & number.ToString
         Loop Until (From element In Gauges Where element.GaugeName = intendedName Select element).FirstOrDefault Is Nothing
         Return intendedName
     End Function
     ' shift Gauge to back by one in the draw order 
     Private Sub MoveGaugeToBack()
         For index As Integer = 0 To Gauges.Count - 1
-            Dim GCurrent As GaugeBase = Gauges.Item(index)
-            If GCurrent._isSelected Then
+            Dim current As GaugeBase = Gauges.Item(index)
+            If current._isSelected Then
 
-                Dim x1current As Integer = GCurrent._originX
-                Dim y1current As Integer = GCurrent._originY
-                Dim rectCurrent As New Rectangle(x1current, y1current, GCurrent._width, GCurrent._height)
-
-
-                Dim x1i, y1i As Integer
-                Dim rectI As New Rectangle
+                Dim currentRect As New Rectangle(current._originX, current._originY, current._width, current._height)
+                Dim otherRect As Rectangle
 
                 ' Scans from index 0 upward, so the target is the lowest-indexed overlapping
                 ' gauge. The selected gauge is shifted down to that position. Example: in
                 ' [A,B,C,D], with D selected and overlapping only B, the result is [A,D,B,C]. With
                 ' no overlap, the order is unchanged.
                 For i As Integer = 0 To index - 1 'no need to inspect the reset of the list - only those underneath
-                    Dim GI As GaugeBase = Gauges.Item(i)
-                    x1i = GI._originX
-                    y1i = GI._originY
-                    rectI = New Rectangle(x1i, y1i, GI._width, GI._height)
-                    If rectCurrent.IntersectsWith(rectI) Then
+                    Dim other As GaugeBase = Gauges.Item(i)
+                    otherRect = New Rectangle(other._originX, other._originY, other._width, other._height)
+                    If currentRect.IntersectsWith(otherRect) Then
                         For k As Integer = index To i + 1 Step -1
                             GaugeListUtilities.SwapItems(Gauges, k, k - 1)
                         Next
@@ -688,27 +681,19 @@ Friend NotInheritable Class GaugeCanvas
     ' shift current control to the front by one in draw order 
     Private Sub MoveGaugeToFront()
         For index As Integer = 0 To Gauges.Count - 1
-            Dim GCurrent As GaugeBase = Gauges.Item(index)
-            If GCurrent._isSelected Then
+            Dim current As GaugeBase = Gauges.Item(index)
+            If current._isSelected Then
 
-                Dim x1current As Integer = GCurrent._originX
-                Dim y1current As Integer = GCurrent._originY
-                Dim rectCurrent As New Rectangle(x1current, y1current, GCurrent._width, GCurrent._height)
-
-
-                Dim x1i, y1i As Integer
-                Dim rectI As New Rectangle
+                Dim currentRect As New Rectangle(current._originX, current._originY, current._width, current._height)
+                Dim otherRect As Rectangle
 
                 ' Scans from the top down, so the target is the highest-indexed overlapping gauge.
                 ' Example: in [A,B,C,D], with A selected and overlapping only C, the result is
                 ' [B,C,A,D].
                 For i As Integer = Gauges.Count - 1 To index + 1 Step -1
-                    Dim GI As GaugeBase = Gauges.Item(i)
-                    x1i = GI._originX
-                    y1i = GI._originY
-
-                    rectI = New Rectangle(x1i, y1i, GI._width, GI._height)
-                    If rectCurrent.IntersectsWith(rectI) Then
+                    Dim other As GaugeBase = Gauges.Item(i)
+                    otherRect = New Rectangle(other._originX, other._originY, other._width, other._height)
+                    If currentRect.IntersectsWith(otherRect) Then
                         For k As Integer = index To i - 1
                             GaugeListUtilities.SwapItems(Gauges, k, k + 1)
                         Next
@@ -720,19 +705,19 @@ Friend NotInheritable Class GaugeCanvas
         Next
     End Sub
     ''' <summary>
-    ''' The first call takes the binding from the gauge with _isSelected, and stays Nothing if there
+    ''' The first call takes the text layout from the gauge with _isSelected, and stays Nothing if there
     ''' is none. The next call clears it.
     ''' </summary>
     Public Sub ToggleLinkSource()
-        If _copiedgauge Is Nothing Then
+        If _copiedLayout Is Nothing Then
             For Each gauge As GaugeBase In Gauges
                 If gauge._isSelected Then
-                    _copiedgauge = gauge.GetBinding()
+                    _copiedLayout = gauge.GetTextLayout()
                     Exit For
                 End If
             Next
         Else
-            _copiedgauge = Nothing
+            _copiedLayout = Nothing
         End If
     End Sub
     ''' <summary>
@@ -746,10 +731,10 @@ Friend NotInheritable Class GaugeCanvas
         Next
         Return False
     End Function
-    Friend Sub SetAllModified(ByVal parameter As Boolean)
-        _allModified = parameter
+    Friend Sub SetAllModified(ByVal modified As Boolean)
+        _allModified = modified
         For Each gauge As GaugeBase In Gauges
-            gauge.SetRedrawNeeded(parameter)
+            gauge.SetRedrawNeeded(modified)
         Next
     End Sub
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)

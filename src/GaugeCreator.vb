@@ -409,11 +409,11 @@ Friend MustInherit Class GaugeBase
         _height += dHeight
     End Sub
 
-    Friend Overridable Function GetBinding() As ParseHelpers.TextLayoutOptions
+    Friend Overridable Function GetTextLayout() As ParseHelpers.TextLayoutOptions
         Return Nothing
     End Function
 
-    Friend Overridable Sub SetBinding(ByVal value As ParseHelpers.TextLayoutOptions)
+    Friend Overridable Sub SetTextLayout(ByVal value As ParseHelpers.TextLayoutOptions)
     End Sub
 
 #End Region

@@ -515,29 +515,28 @@ Friend Class LabelledGauge
         UnitsPosition = New Point(unitsX, unitsY)
     End Sub
 
-    Friend Overrides Function GetBinding() As ParseHelpers.TextLayoutOptions
-        Dim templateValues = New ParseHelpers.TextLayoutOptions
-        ' Font sizes and alignments are packed into these slots. SetBinding must read each value
-        ' back from the same slot, so keep both methods in step.
-        templateValues.SetIndent(LabelFontSize)
-        templateValues.SetSpacing(DisplayValueFontSize)
-        templateValues.SetHorizontalAlignment(TextAlignment)
-        templateValues.SetVerticalAlignment(PeakValueAlignment)
-        templateValues.SetLineCount(PeakValueFontSize)
-        templateValues.SetPadding(UnitFontSize)
-        Return templateValues
+    Friend Overrides Function GetTextLayout() As ParseHelpers.TextLayoutOptions
+        Dim layout = New ParseHelpers.TextLayoutOptions
+        ' SetTextLayout reads each value back into the property it came from.
+        layout.SetLabelFontSize(LabelFontSize)
+        layout.SetValueFontSize(DisplayValueFontSize)
+        layout.SetValueAlignment(TextAlignment)
+        layout.SetPeakAlignment(PeakValueAlignment)
+        layout.SetPeakFontSize(PeakValueFontSize)
+        layout.SetUnitsFontSize(UnitFontSize)
+        Return layout
     End Function
 
-    Friend Overrides Sub SetBinding(layoutData As ParseHelpers.TextLayoutOptions)
-        LabelFontSize = layoutData.GetIndent()
+    Friend Overrides Sub SetTextLayout(layoutData As ParseHelpers.TextLayoutOptions)
+        LabelFontSize = layoutData.GetLabelFontSize()
         ' The value font size and the peak settings are written straight to fields, so they do not
         ' flag a redraw themselves. Changes to them alone are picked up only if one of the
         ' property assignments here flags a redraw.
-        _valueFontSize = layoutData.GetSpacing()
-        TextAlignment = layoutData.GetHorizontalAlignment()
-        _peakAlignment = layoutData.GetVerticalAlignment()
-        _peakFontSize = layoutData.GetLineCount()
-        UnitFontSize = layoutData.GetPadding()
+        _valueFontSize = layoutData.GetValueFontSize()
+        TextAlignment = layoutData.GetValueAlignment()
+        _peakAlignment = layoutData.GetPeakAlignment()
+        _peakFontSize = layoutData.GetPeakFontSize()
+        UnitFontSize = layoutData.GetUnitsFontSize()
     End Sub
 
 End Class

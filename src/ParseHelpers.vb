@@ -55,48 +55,48 @@ Friend Module ParseHelpers
 
     ''' <summary>The text layout that one labelled gauge hands on to another.</summary>
     Friend NotInheritable Class TextLayoutOptions
-        Private _indent As Integer
-        Private _spacing As Integer
-        Private _lineCount As Integer
-        Private _padding As Integer
-        Private _horizontalAlignment As StringAlignment
-        Private _verticalAlignment As StringAlignment
+        Private _labelFontSize As Integer
+        Private _valueFontSize As Integer
+        Private _peakFontSize As Integer
+        Private _unitsFontSize As Integer
+        Private _valueAlignment As StringAlignment
+        Private _peakAlignment As StringAlignment
 
-        Public Function GetIndent() As Integer
-            Return _indent
+        Public Function GetLabelFontSize() As Integer
+            Return _labelFontSize
         End Function
-        Public Sub SetIndent(ByVal value As Integer)
-            _indent = value
+        Public Sub SetLabelFontSize(ByVal value As Integer)
+            _labelFontSize = value
         End Sub
-        Public Function GetSpacing() As Integer
-            Return _spacing
+        Public Function GetValueFontSize() As Integer
+            Return _valueFontSize
         End Function
-        Public Sub SetSpacing(ByVal value As Integer)
-            _spacing = value
+        Public Sub SetValueFontSize(ByVal value As Integer)
+            _valueFontSize = value
         End Sub
-        Public Function GetLineCount() As Integer
-            Return _lineCount
+        Public Function GetPeakFontSize() As Integer
+            Return _peakFontSize
         End Function
-        Public Sub SetLineCount(ByVal value As Integer)
-            _lineCount = value
+        Public Sub SetPeakFontSize(ByVal value As Integer)
+            _peakFontSize = value
         End Sub
-        Public Function GetPadding() As Integer
-            Return _padding
+        Public Function GetUnitsFontSize() As Integer
+            Return _unitsFontSize
         End Function
-        Public Sub SetPadding(ByVal value As Integer)
-            _padding = value
+        Public Sub SetUnitsFontSize(ByVal value As Integer)
+            _unitsFontSize = value
         End Sub
-        Public Function GetHorizontalAlignment() As StringAlignment
-            Return _horizontalAlignment
+        Public Function GetValueAlignment() As StringAlignment
+            Return _valueAlignment
         End Function
-        Public Sub SetHorizontalAlignment(ByVal value As StringAlignment)
-            _horizontalAlignment = value
+        Public Sub SetValueAlignment(ByVal value As StringAlignment)
+            _valueAlignment = value
         End Sub
-        Public Function GetVerticalAlignment() As StringAlignment
-            Return _verticalAlignment
+        Public Function GetPeakAlignment() As StringAlignment
+            Return _peakAlignment
         End Function
-        Public Sub SetVerticalAlignment(ByVal value As StringAlignment)
-            _verticalAlignment = value
+        Public Sub SetPeakAlignment(ByVal value As StringAlignment)
+            _peakAlignment = value
         End Sub
     End Class
 
