@@ -69,11 +69,11 @@ Friend MustInherit Class ButtonGaugeBase
             If Value <> _buttonImage Then
                 _buttonImage = Value
 
-                ' Resolved relative to Program.ImageFolder. A missing file clears the bitmap, and
+                ' Resolved relative to Program.TemplateFolder. A missing file clears the bitmap, and
                 ' nothing is drawn.
                 _buttonBitmap?.Dispose()
-                If File.Exists(Program.ImageFolder & "\" & _buttonImage) Then
-                    _buttonBitmap = New Bitmap(Path.Combine(Program.ImageFolder, _buttonImage))
+                If File.Exists(Program.TemplateFolder & "\" & _buttonImage) Then
+                    _buttonBitmap = New Bitmap(Path.Combine(Program.TemplateFolder, _buttonImage))
                 Else
                     _buttonBitmap = Nothing
                 End If

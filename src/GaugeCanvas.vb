@@ -79,7 +79,7 @@ Friend NotInheritable Class GaugeCanvas
                         ' found, so a missing picture stops the load here.
                         SetImageName(strings(1).ToString)
                         If _background Is Nothing Then
-                            Throw New Exception(StringResolver.Resolve(-858192957) & filename & StringResolver.Resolve(-858192936) & Program.ImageFolder & StringResolver.Resolve(-858191339) & strings(1).ToString)
+                            Throw New Exception(StringResolver.Resolve(-858192957) & filename & StringResolver.Resolve(-858192936) & Program.TemplateFolder & StringResolver.Resolve(-858191339) & strings(1).ToString)
                         End If
                         ' The header ends at the background entry. That entry is not added to
                         ' _header because SaveTo writes it again from GetImageName.
@@ -143,13 +143,13 @@ Friend NotInheritable Class GaugeCanvas
         SetAllModified(True)
     End Sub
     ''' <summary>
-    ''' Looks in Program.ImageFolder first, then in a folder under Program.AppFolder. Returns
+    ''' Looks in Program.TemplateFolder first, then in a folder under Program.AppFolder. Returns
     ''' Nothing when neither holds the file.
     ''' </summary>
     Public Function ResolveImagePath() As String
 
-        If System.IO.File.Exists(Program.ImageFolder & StringResolver.Resolve(-858191339) & _imageName) Then
-            Return Program.ImageFolder & StringResolver.Resolve(-858191339) & _imageName
+        If System.IO.File.Exists(Program.TemplateFolder & StringResolver.Resolve(-858191339) & _imageName) Then
+            Return Program.TemplateFolder & StringResolver.Resolve(-858191339) & _imageName
         End If
         If System.IO.File.Exists(System.IO.Path.Combine(Program.AppFolder, StringResolver.Resolve(-858190575)) & StringResolver.Resolve(-858191339) & _imageName) Then
             Return System.IO.Path.Combine(Program.AppFolder, StringResolver.Resolve(-858190575)) & StringResolver.Resolve(-858191339) & _imageName

@@ -127,8 +127,8 @@ Friend NotInheritable Class ImageArcGauge : Inherits PointerGauge
         Set(ByVal value As String)
             _imageFile = value
             _image?.Dispose()
-            If System.IO.File.Exists(ImageFolder & "\" & _imageFile) Then
-                _image = New Bitmap(System.IO.Path.Combine(ImageFolder, _imageFile))
+            If System.IO.File.Exists(TemplateFolder & "\" & _imageFile) Then
+                _image = New Bitmap(System.IO.Path.Combine(TemplateFolder, _imageFile))
             Else
                 _image = Nothing
             End If

@@ -141,7 +141,7 @@ Friend Module ParseHelpers
 
     ''' <summary>
     ''' Opens a file dialog on the pictures in the templates folder and returns the chosen file's
-    ''' name, which the image setters resolve against Program.ImageFolder. Cancel keeps the value.
+    ''' name, which the image setters resolve against Program.TemplateFolder. Cancel keeps the value.
     ''' </summary>
     Friend NotInheritable Class OpenFilteredFileName : Inherits UITypeEditor
         Public Overrides Function GetEditStyle(ByVal context As ITypeDescriptorContext) As UITypeEditorEditStyle
@@ -151,7 +151,7 @@ Friend Module ParseHelpers
         Public Overrides Function EditValue(ByVal context As ITypeDescriptorContext, ByVal provider As IServiceProvider, ByVal value As Object) As Object
             Using dialog As New OpenFileDialog
                 dialog.Filter = PictureFilter
-                dialog.InitialDirectory = Program.ImageFolder
+                dialog.InitialDirectory = Program.TemplateFolder
                 If dialog.ShowDialog() = DialogResult.OK Then
                     Return Path.GetFileName(dialog.FileName)
                 End If
@@ -182,14 +182,14 @@ Friend Module ParseHelpers
                     dialog.InitialDirectory = imageFolder
                     dialog.FileName = current.Substring(ImagePrefix.Length)
                 Else
-                    dialog.InitialDirectory = Program.ImageFolder
+                    dialog.InitialDirectory = Program.TemplateFolder
                     dialog.FileName = If(current.StartsWith(TemplatePrefix, StringComparison.OrdinalIgnoreCase), current.Substring(TemplatePrefix.Length), String.Empty)
                 End If
                 If dialog.ShowDialog() <> DialogResult.OK Then
                     Return Nothing
                 End If
                 Dim folder As String = Path.GetFullPath(Path.GetDirectoryName(dialog.FileName))
-                If String.Equals(folder, Path.GetFullPath(Program.ImageFolder), StringComparison.OrdinalIgnoreCase) Then
+                If String.Equals(folder, Path.GetFullPath(Program.TemplateFolder), StringComparison.OrdinalIgnoreCase) Then
                     Return TemplatePrefix & Path.GetFileName(dialog.FileName)
                 End If
                 If String.Equals(folder, Path.GetFullPath(imageFolder), StringComparison.OrdinalIgnoreCase) Then

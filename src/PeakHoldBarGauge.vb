@@ -19,7 +19,7 @@ Friend NotInheritable Class PeakHoldBarGauge
 
 	Private Sub New(ByVal name As String, ByVal _logReference As String, ByVal _barImage As String, ByVal rect As RectangleF, ByVal _valStart As Double, ByVal _valEnd As Double, ByVal _showDirection As ParseHelpers.ArrowDirection, ByVal _showPeakHold As Boolean, ByVal _barPenColor As String, ByVal _barPenWidth As Integer, ByVal _peakHoldMS As Double, ByVal _pixelStep As Integer, ByVal notes As String)
 		GaugeName = name
-		' Setting BarImage loads the bitmap from Program.ImageFolder. An empty name or a missing
+		' Setting BarImage loads the bitmap from Program.TemplateFolder. An empty name or a missing
 		' file leaves it Nothing, and then DrawGauge draws nothing.
 		SetLogReference(_logReference)
 		SetNotes(notes)
@@ -318,8 +318,8 @@ Friend NotInheritable Class PeakHoldBarGauge
 			If value <> barImageFilename Then
 				barImageFilename = value
 				barImageBitmap?.Dispose()
-				If System.IO.File.Exists(Program.ImageFolder & "\" & barImageFilename) Then
-					barImageBitmap = New Bitmap(System.IO.Path.Combine(Program.ImageFolder, barImageFilename))
+				If System.IO.File.Exists(Program.TemplateFolder & "\" & barImageFilename) Then
+					barImageBitmap = New Bitmap(System.IO.Path.Combine(Program.TemplateFolder, barImageFilename))
 				Else
 					barImageBitmap = Nothing
 				End If

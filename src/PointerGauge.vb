@@ -185,11 +185,11 @@ MustInherit Class PointerGauge
         Set(ByVal value As String)
             If value <> _capImageFile Then
                 _capImageFile = value
-                ' The file name is resolved under ImageFolder. A missing file clears the image but
+                ' The file name is resolved under TemplateFolder. A missing file clears the image but
                 ' keeps the name.
                 _capImage?.Dispose()
-                If File.Exists(ImageFolder & "\" & _capImageFile) Then
-                    _capImage = New Bitmap(Path.Combine(ImageFolder, _capImageFile))
+                If File.Exists(TemplateFolder & "\" & _capImageFile) Then
+                    _capImage = New Bitmap(Path.Combine(TemplateFolder, _capImageFile))
                 Else
                     _capImage = Nothing
                 End If

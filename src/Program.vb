@@ -9,7 +9,7 @@ Module Program
     ''' separator, and a share path keeps its leading double backslash.
     ''' </summary>
     Public AppFolder As String = If(Application.StartupPath.EndsWith("\"), Application.StartupPath, Application.StartupPath & "\")
-    Public ImageFolder As String = System.IO.Path.Combine(AppFolder, "gauges")
+    Public TemplateFolder As String = System.IO.Path.Combine(AppFolder, "gauges")
     Friend MainForm As New MainForm
 
     <STAThread()> _

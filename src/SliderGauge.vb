@@ -207,12 +207,12 @@ Friend NotInheritable Class SliderGauge
             If Value <> _sliderImage Then
                 _sliderImage = Value
 
-                ' Images are resolved relative to Program.ImageFolder. A loaded track image sets
+                ' Images are resolved relative to Program.TemplateFolder. A loaded track image sets
                 ' the gauge size to its own pixel size. A missing file falls back to 100 x 50 with
                 ' nothing drawn.
                 _sliderBitmap?.Dispose()
-                If File.Exists(Program.ImageFolder & "\" & _sliderImage) Then
-                    _sliderBitmap = New Bitmap(Path.Combine(Program.ImageFolder, _sliderImage))
+                If File.Exists(Program.TemplateFolder & "\" & _sliderImage) Then
+                    _sliderBitmap = New Bitmap(Path.Combine(Program.TemplateFolder, _sliderImage))
                     _width = _sliderBitmap.Width
                     _height = _sliderBitmap.Height
                 Else
@@ -239,8 +239,8 @@ Friend NotInheritable Class SliderGauge
                 ' A missing icon file leaves the icon undrawn, but the track and text still
                 ' render.
                 _sliderIconBitmap?.Dispose()
-                If File.Exists(Program.ImageFolder & "\" & _sliderIconImage) Then
-                    _sliderIconBitmap = New Bitmap(Path.Combine(Program.ImageFolder, _sliderIconImage))
+                If File.Exists(Program.TemplateFolder & "\" & _sliderIconImage) Then
+                    _sliderIconBitmap = New Bitmap(Path.Combine(Program.TemplateFolder, _sliderIconImage))
                 Else
                     _sliderIconBitmap = Nothing
                 End If

@@ -182,8 +182,8 @@ NotInheritable Class TriggerGauge
             If value <> _triggerImageFile Then
                 _triggerImageFile = value
                 _triggerImage?.Dispose()
-                If File.Exists(ImageFolder & "\" & _triggerImageFile) Then
-                    _triggerImage = New Bitmap(Path.Combine(ImageFolder, _triggerImageFile))
+                If File.Exists(TemplateFolder & "\" & _triggerImageFile) Then
+                    _triggerImage = New Bitmap(Path.Combine(TemplateFolder, _triggerImageFile))
                     _width = _triggerImage.Width
                     _height = _triggerImage.Height
                 Else

@@ -180,7 +180,7 @@ Public Class CanvasTests
         Dim canvas As GaugeCanvas = OpenCanvas(Trigger("A", 0, 0), LineWith(5, 1, "B", 10, "two\nlines"))
         Drag(canvas, 10, 10, 5, 5)
         Assert.True(canvas.HasPendingChanges())
-        Dim target As String = Path.Combine(Program.ImageFolder, "copy.eptz")
+        Dim target As String = Path.Combine(Program.TemplateFolder, "copy.eptz")
         canvas.SaveTo(target)
         Assert.False(canvas.HasPendingChanges())
         Assert.Equal(target, canvas.GetFilePath())

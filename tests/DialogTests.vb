@@ -10,11 +10,11 @@ Public Class DialogTests
     <Fact>
     Public Sub BackgroundChooserNamesThePictureByItsFolder()
         NewTemplatesFolder()
-        Dim appFolder As String = Path.GetDirectoryName(Program.ImageFolder)
+        Dim appFolder As String = Path.GetDirectoryName(Program.TemplateFolder)
         WritePicture("bg.png", 4, 4, Color.Blue)
         Assert.Equal("Template Folder\bg.png", Answer("Open", Nothing, Function() ParseHelpers.ChooseNewImageDialog.ChooseNewRelativePath(appFolder, "Template Folder\bg.png", "Template Folder\")))
         Dim imageFolder As String = Directory.CreateDirectory(Path.Combine(appFolder, "Image Folder")).FullName
-        System.IO.File.Copy(Path.Combine(Program.ImageFolder, "bg.png"), Path.Combine(imageFolder, "other.png"))
+        System.IO.File.Copy(Path.Combine(Program.TemplateFolder, "bg.png"), Path.Combine(imageFolder, "other.png"))
         Assert.Equal("Image Folder\other.png", Answer("Open", Nothing, Function() ParseHelpers.ChooseNewImageDialog.ChooseNewRelativePath(appFolder, "Image Folder\other.png", "Template Folder\")))
         Assert.Null(Answer("Cancel", Nothing, Function() ParseHelpers.ChooseNewImageDialog.ChooseNewRelativePath(appFolder, String.Empty, "Template Folder\")))
     End Sub

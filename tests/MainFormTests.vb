@@ -9,9 +9,9 @@ Imports System.Reflection
 Public NotInheritable Class MainFormFixture
     Implements IDisposable
 
-    Private Shared ReadOnly Handlers() As String = {"HoverEntered", "OnNewBackground", "HoverLeft", "OnBackgroundChanged",
-        "GaugeSelected", "OnNewBackgroundSelected", "GaugeDeselected", "OnBackgroundDeleted", "GaugeMoved", "OnBackgroundGaugeRenamed",
-        "GaugeAdded", "OnBackgroundGaugeCopied", "GaugeRemoved", "OnBackgroundGaugeDeselected"}
+    Private Shared ReadOnly Handlers() As String = {"HoverEntered", "OnHoverEntered", "HoverLeft", "OnHoverLeft",
+        "GaugeSelected", "OnGaugeSelected", "GaugeDeselected", "OnGaugeDeselected", "GaugeMoved", "OnGaugeMoved",
+        "GaugeAdded", "OnGaugeAdded", "GaugeRemoved", "OnGaugeRemoved"}
 
     Public Sub New()
         For i As Integer = 0 To Handlers.Length - 1 Step 2
@@ -36,7 +36,7 @@ Public Class MainFormTests
 
     Private ReadOnly Property Canvas As GaugeCanvas
         Get
-            Return CType(GetType(MainForm).GetField("SelectedPolyBackground", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(form), GaugeCanvas)
+            Return CType(GetType(MainForm).GetField("SelectedCanvas", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(form), GaugeCanvas)
         End Get
     End Property
 
@@ -61,7 +61,7 @@ Public Class MainFormTests
         NewTemplatesFolder()
         WriteTemplate("zeta")
         WriteTemplate("alpha")
-        System.IO.File.WriteAllText(Path.Combine(Program.ImageFolder, "readme.txt"), "")
+        System.IO.File.WriteAllText(Path.Combine(Program.TemplateFolder, "readme.txt"), "")
         CallPrivate(form, "RefreshTemplates")
         Assert.Equal(New Object() {"alpha", "zeta"}, form.Lst_Templates.Items.Cast(Of Object)().ToArray())
     End Sub
@@ -70,7 +70,7 @@ Public Class MainFormTests
     Public Sub PickingATemplateOpensItOnTheCanvas()
         Dim opened As GaugeCanvas = OpenFromList(Trigger("A", 0), DefaultLine(2))
         Assert.NotNull(opened)
-        Assert.Equal(Path.Combine(Program.ImageFolder, "t.eptz"), opened.GetFilePath())
+        Assert.Equal(Path.Combine(Program.TemplateFolder, "t.eptz"), opened.GetFilePath())
         Assert.Contains(opened, form.SplitContainer3.Panel1.Controls.Cast(Of Control)())
         Assert.False(form.TextBox1.Visible)
         Assert.Equal(New Object() {"A", "Needle"}, form.cboSelectGauge.Items.Cast(Of Object)().ToArray())
@@ -180,13 +180,13 @@ Public Class MainFormTests
     Public Sub TemplatesFolderChangesUpdateTheList()
         NewTemplatesFolder()
         form.Lst_Templates.Items.Clear()
-        Dim folder As String = Program.ImageFolder
-        CallPrivate(form, "OnBackgroundFileSystemWatcherEvent", Nothing, New FileSystemEventArgs(WatcherChangeTypes.Created, folder, "new.eptz"))
-        CallPrivate(form, "OnBackgroundFileSystemWatcherEvent", Nothing, New FileSystemEventArgs(WatcherChangeTypes.Created, folder, "old.eptz"))
+        Dim folder As String = Program.TemplateFolder
+        CallPrivate(form, "OnTemplateFolderChanged", Nothing, New FileSystemEventArgs(WatcherChangeTypes.Created, folder, "new.eptz"))
+        CallPrivate(form, "OnTemplateFolderChanged", Nothing, New FileSystemEventArgs(WatcherChangeTypes.Created, folder, "old.eptz"))
         form.OnTemplateFileRenamed(Nothing, New RenamedEventArgs(WatcherChangeTypes.Renamed, folder, "renamed.eptz", "new.eptz"))
         form.OnTemplateFileRenamed(Nothing, New RenamedEventArgs(WatcherChangeTypes.Renamed, folder, "old.bak", "old.eptz"))
         Assert.Equal(New Object() {"renamed"}, form.Lst_Templates.Items.Cast(Of Object)().ToArray())
-        CallPrivate(form, "OnBackgroundFileSystemWatcherEvent", Nothing, New FileSystemEventArgs(WatcherChangeTypes.Deleted, folder, "renamed.eptz"))
+        CallPrivate(form, "OnTemplateFolderChanged", Nothing, New FileSystemEventArgs(WatcherChangeTypes.Deleted, folder, "renamed.eptz"))
         Assert.Empty(form.Lst_Templates.Items)
     End Sub
 
@@ -195,7 +195,7 @@ Public Class MainFormTests
         Dim opened As GaugeCanvas = OpenFromList(Trigger("A", 0))
         WriteTemplate("t", Trigger("A", 100))
         ' The event as the templates-folder watcher reports it.
-        Answer("Yes", Nothing, Function() CallPrivate(form, "OnBackgroundFileSystemWatcherEvent", Nothing, New FileSystemEventArgs(WatcherChangeTypes.Changed, Program.ImageFolder, "t.eptz")))
+        Answer("Yes", Nothing, Function() CallPrivate(form, "OnTemplateFolderChanged", Nothing, New FileSystemEventArgs(WatcherChangeTypes.Changed, Program.TemplateFolder, "t.eptz")))
         Assert.NotSame(opened, Canvas)
         Assert.Equal(Build(Trigger("A", 100)).ToLogLine(), Canvas.Gauges(0).ToLogLine())
     End Sub
@@ -204,7 +204,7 @@ Public Class MainFormTests
     Public Sub SaveAsWritesTheCopyAndListsIt()
         Dim opened As GaugeCanvas = OpenFromList(Trigger("A", 0))
         Answer("Save", "copy.eptz", Function() CallPrivate(form, "Btn_SaveAs_Click", form, EventArgs.Empty))
-        Dim copy As String = Path.Combine(Program.ImageFolder, "copy.eptz")
+        Dim copy As String = Path.Combine(Program.TemplateFolder, "copy.eptz")
         Assert.True(System.IO.File.Exists(copy))
         Assert.Equal(New Object() {"copy", "t"}, form.Lst_Templates.Items.Cast(Of Object)().ToArray())
         Assert.Equal("copy", form.Lst_Templates.SelectedItem)

@@ -13,7 +13,7 @@ Friend Module TestSupport
     Friend Function NewTemplatesFolder() As String
         Dim folder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"), "gauges")
         Directory.CreateDirectory(folder)
-        Program.ImageFolder = folder
+        Program.TemplateFolder = folder
         Return folder
     End Function
 
@@ -41,7 +41,7 @@ Friend Module TestSupport
 
     ''' <summary>Writes name.eptz into the templates folder: the header line, then the lines.</summary>
     Friend Function WriteTemplate(ByVal name As String, ByVal ParamArray lines() As String) As String
-        Dim file As String = Path.Combine(Program.ImageFolder, name & ".eptz")
+        Dim file As String = Path.Combine(Program.TemplateFolder, name & ".eptz")
         System.IO.File.WriteAllLines(file, New String() {Header}.Concat(lines).ToArray())
         Return file
     End Function
@@ -119,7 +119,7 @@ Friend Module TestSupport
             Using g As Graphics = Graphics.FromImage(picture)
                 g.Clear(fill)
             End Using
-            picture.Save(Path.Combine(Program.ImageFolder, name), Imaging.ImageFormat.Png)
+            picture.Save(Path.Combine(Program.TemplateFolder, name), Imaging.ImageFormat.Png)
         End Using
     End Sub
 
