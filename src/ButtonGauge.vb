@@ -14,7 +14,7 @@ NotInheritable Class ButtonGauge
     ''' The click rectangle doubles as the gauge bounds: left and top become the origin, width goes
     ''' to _width and height to _height.
     ''' </summary>
-    Private Sub New(ByVal sName As String, ByVal sImage As String, ByVal sAction As String, ByVal clickRect As RectangleF, ByVal labelOffsetX As Integer, ByVal labelOffsetY As Integer, ByVal sNotes As String)
+    Private Sub New(ByVal sName As String, ByVal sImage As String, ByVal sAction As String, ByVal clickRect As RectangleF, ByVal imageOffsetX As Integer, ByVal imageOffsetY As Integer, ByVal sNotes As String)
 
         Me.GaugeName = sName
         SetLogReference(String.Empty)
@@ -22,8 +22,8 @@ NotInheritable Class ButtonGauge
         ButtonImage = sImage
         _actionName = sAction
         _clickRect = clickRect
-        _labelOffsetX = labelOffsetX
-        _labelOffsetY = labelOffsetY
+        _imageOffsetX = imageOffsetX
+        _imageOffsetY = imageOffsetY
         _originX = CInt(clickRect.Left)
         _originY = CInt(clickRect.Top)
         _width = CInt(clickRect.Width)
@@ -89,18 +89,18 @@ NotInheritable Class ButtonGauge
             Dim rectangle As Rectangle
             ' Pure red (255,0,0) is the colour key, so every red pixel in the image becomes
             ' transparent, not only the background.
-            Dim m_ialpha As New ImageAttributes
+            Dim attributes As New ImageAttributes
 
             ' Make the background transparent.
-            m_ialpha.SetColorKey(Color.FromArgb(255, 0, 0), Color.FromArgb(255, 0, 0))
+            attributes.SetColorKey(Color.FromArgb(255, 0, 0), Color.FromArgb(255, 0, 0))
 
             ' Pick the destination rectangle.
-            rectangle = New Rectangle(CInt(_clickRect.X + _labelOffsetX), CInt(_clickRect.Y + _labelOffsetY), _buttonBitmap.Width, _buttonBitmap.Height)
+            rectangle = New Rectangle(CInt(_clickRect.X + _imageOffsetX), CInt(_clickRect.Y + _imageOffsetY), _buttonBitmap.Width, _buttonBitmap.Height)
 
-            ' The bitmap is drawn at its own size, shifted from the click area by the label
+            ' The bitmap is drawn at its own size, shifted from the click area by the image
             ' offsets; the click area size does not scale it.
-            painter.DrawImage(_buttonBitmap, rectangle, 0, 0, _buttonBitmap.Width, _buttonBitmap.Height, GraphicsUnit.Pixel, m_ialpha)
-            m_ialpha.Dispose()
+            painter.DrawImage(_buttonBitmap, rectangle, 0, 0, _buttonBitmap.Width, _buttonBitmap.Height, GraphicsUnit.Pixel, attributes)
+            attributes.Dispose()
         End If
     End Sub
 

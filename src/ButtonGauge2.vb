@@ -12,7 +12,7 @@ Friend NotInheritable Class ButtonGauge2
     Friend _templateFileName As String
 
 #Region "Constructor"
-    Private Sub New(ByVal newGaugeName As String, ByVal newButtonImage As String, ByVal TemplateFile As String, ByVal position As RectangleF, ByVal LabelOffsetX As Integer, ByVal LabelOffsetY As Integer, ByVal notes As String)
+    Private Sub New(ByVal newGaugeName As String, ByVal newButtonImage As String, ByVal TemplateFile As String, ByVal clickRect As RectangleF, ByVal imageOffsetX As Integer, ByVal imageOffsetY As Integer, ByVal notes As String)
 
         GaugeName = newGaugeName
         SetLogReference(String.Empty)
@@ -21,14 +21,14 @@ Friend NotInheritable Class ButtonGauge2
         ' last line clears.
         ButtonImage = newButtonImage
         _templateFileName = TemplateFile
-        _clickRect = position
-        _labelOffsetX = LabelOffsetX
-        _labelOffsetY = LabelOffsetY
+        _clickRect = clickRect
+        _imageOffsetX = imageOffsetX
+        _imageOffsetY = imageOffsetY
 
-        _originX = CInt(position.Left)
-        _originY = CInt(position.Top)
-        _width = CInt(position.Width)
-        _height = CInt(position.Height)
+        _originX = CInt(clickRect.Left)
+        _originY = CInt(clickRect.Top)
+        _width = CInt(clickRect.Width)
+        _height = CInt(clickRect.Height)
 
         ' A freshly built gauge starts with no pending edit.
         SetRedrawNeeded(False)
@@ -93,7 +93,7 @@ Friend NotInheritable Class ButtonGauge2
             attr.SetColorKey(Color.FromArgb(255, 0, 0), Color.FromArgb(255, 0, 0))
             ' The image is drawn at its natural size, offset within the click area. It is not
             ' scaled to the area.
-            Dim destRect As Rectangle = New Rectangle(CInt(_clickRect.X + _labelOffsetX), CInt(_clickRect.Y + _labelOffsetY), _buttonBitmap.Width, _buttonBitmap.Height)
+            Dim destRect As Rectangle = New Rectangle(CInt(_clickRect.X + _imageOffsetX), CInt(_clickRect.Y + _imageOffsetY), _buttonBitmap.Width, _buttonBitmap.Height)
             g.DrawImage(_buttonBitmap, destRect, 0, 0, _buttonBitmap.Width, _buttonBitmap.Height, GraphicsUnit.Pixel, attr)
             attr.Dispose()
         End If

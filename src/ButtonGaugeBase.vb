@@ -12,8 +12,8 @@ Friend MustInherit Class ButtonGaugeBase
 
 #Region "Property"
     Friend _clickRect As RectangleF
-    Friend _labelOffsetX As Integer
-    Friend _labelOffsetY As Integer
+    Friend _imageOffsetX As Integer
+    Friend _imageOffsetY As Integer
     Protected _buttonBitmap As Bitmap
     Private _buttonImage As String
 
@@ -22,8 +22,7 @@ Friend MustInherit Class ButtonGaugeBase
     <DisplayName("Button Click")> _
     Public Property ClickArea As Rectangle
         Get
-            Dim ret As Rectangle = New Rectangle(CInt(_clickRect.X), CInt(_clickRect.Y), CInt(_clickRect.Width), CInt(_clickRect.Height))
-            Return ret
+            Return New Rectangle(CInt(_clickRect.X), CInt(_clickRect.Y), CInt(_clickRect.Width), CInt(_clickRect.Height))
         End Get
         Set(ByVal value As Rectangle)
             ' Compares the float fields against integer input, so any whole-pixel change triggers
@@ -46,13 +45,12 @@ Friend MustInherit Class ButtonGaugeBase
     Public Property LabelPosition As Point
         Get
             ' Offset of the button image from the click area's top-left, not an absolute point.
-            Dim ret As Point = New Point(_labelOffsetX, _labelOffsetY)
-            Return ret
+            Return New Point(_imageOffsetX, _imageOffsetY)
         End Get
         Set(ByVal value As Point)
-            If value.X <> _labelOffsetX Or value.Y <> _labelOffsetY Then
-                _labelOffsetX = value.X
-                _labelOffsetY = value.Y
+            If value.X <> _imageOffsetX Or value.Y <> _imageOffsetY Then
+                _imageOffsetX = value.X
+                _imageOffsetY = value.Y
                 SetRedrawNeeded(True)
             End If
         End Set
@@ -84,15 +82,15 @@ Friend MustInherit Class ButtonGaugeBase
 #End Region
 
 #Region "Paste"
-    Friend Overrides Sub Translate(ByVal OffsetLeft As Integer, ByVal OffsetTop As Integer)
-        MyBase.Translate(OffsetLeft, OffsetTop)
+    Friend Overrides Sub Translate(ByVal dx As Integer, ByVal dy As Integer)
+        MyBase.Translate(dx, dy)
         ' Resyncs the click area from the origin after the base call, keeping the two identical.
         _clickRect.X = _originX
         _clickRect.Y = _originY
     End Sub
 
-    Friend Overrides Sub Offset(ByVal OffsetWidth As Integer, ByVal OffsetHeight As Integer, ByVal OffsetLeft As Integer, ByVal OffsetTop As Integer)
-        MyBase.Offset(OffsetWidth, OffsetHeight, OffsetLeft, OffsetTop)
+    Friend Overrides Sub Offset(ByVal dx As Integer, ByVal dy As Integer, ByVal dWidth As Integer, ByVal dHeight As Integer)
+        MyBase.Offset(dx, dy, dWidth, dHeight)
         _clickRect.X = _originX
         _clickRect.Y = _originY
         _clickRect.Width = _width

@@ -471,14 +471,14 @@ Friend Class LabelledGauge
         End If
     End Sub
 
-    Friend Overrides Sub Translate(aeWidth As Integer, afHeight As Integer)
-        MyBase.Translate(aeWidth, afHeight)
+    Friend Overrides Sub Translate(dx As Integer, dy As Integer)
+        MyBase.Translate(dx, dy)
         ' Order matters here. The label, units and peak offsets are read while _bounds still holds
         ' the old position. _bounds is then reset from the origin fields, and the offsets are
         ' reapplied. This keeps the three areas fixed relative to the gauge. For example, a peak
         ' offset of 20 with the origin moved to 150 puts _peakRect.X at 170.
         Dim labelX, labelY As Integer
-        Dim valueDisplayPosition As New Point(CInt(_peakRect.X - _bounds.X), CInt(_peakRect.Y - _bounds.Y))
+        Dim peakRelative As New Point(CInt(_peakRect.X - _bounds.X), CInt(_peakRect.Y - _bounds.Y))
         Dim unitsX, unitsY As Integer
         labelX = LabelPosition.X
         labelY = LabelPosition.Y
@@ -487,18 +487,18 @@ Friend Class LabelledGauge
         ' Only the position is refreshed here. Width and height are left as they were.
         _bounds.X = _originX
         _bounds.Y = _originY
-        _peakRect.X = _bounds.X + valueDisplayPosition.X
-        _peakRect.Y = _bounds.Y + valueDisplayPosition.Y
+        _peakRect.X = _bounds.X + peakRelative.X
+        _peakRect.Y = _bounds.Y + peakRelative.Y
         ' This goes through the property setter, which compares against the new _bounds. It
         ' therefore moves the rectangle and flags a redraw only if the gauge actually moved.
         LabelPosition = New Point(labelX, labelY)
         UnitsPosition = New Point(unitsX, unitsY)
     End Sub
 
-    Friend Overrides Sub Offset(newX As Integer, newY As Integer, newWidth As Integer, newHeight As Integer)
-        MyBase.Offset(newX, newY, newWidth, newHeight)
+    Friend Overrides Sub Offset(dx As Integer, dy As Integer, dWidth As Integer, dHeight As Integer)
+        MyBase.Offset(dx, dy, dWidth, dHeight)
         Dim labelX, labelY As Integer
-        Dim valueDisplayPosition As New Point(CInt(_peakRect.X - _bounds.X), CInt(_peakRect.Y - _bounds.Y))
+        Dim peakRelative As New Point(CInt(_peakRect.X - _bounds.X), CInt(_peakRect.Y - _bounds.Y))
         Dim unitsX, unitsY As Integer
         labelX = LabelPosition.X
         labelY = LabelPosition.Y
@@ -509,8 +509,8 @@ Friend Class LabelledGauge
         _bounds.Y = _originY
         _bounds.Width = _width
         _bounds.Height = _height
-        _peakRect.X = _bounds.X + valueDisplayPosition.X
-        _peakRect.Y = _bounds.Y + valueDisplayPosition.Y
+        _peakRect.X = _bounds.X + peakRelative.X
+        _peakRect.Y = _bounds.Y + peakRelative.Y
         LabelPosition = New Point(labelX, labelY)
         UnitsPosition = New Point(unitsX, unitsY)
     End Sub

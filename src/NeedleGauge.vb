@@ -118,35 +118,35 @@ Friend NotInheritable Class NeedleGauge
     Friend Overrides Sub DrawGauge(ByRef g As Graphics)
 
         '-- Linear ----------------------------------------------------------------------------------------
-        Dim plValue As Double
+        Dim value As Double
         ' Milli-unit input is scaled by 0.001 before it is compared with the value range.
         If _valueUnit = ParseHelpers.ValueUnit.Milli Then
-            plValue = _currentValue * 0.001
+            value = _currentValue * 0.001
         Else
-            plValue = _currentValue
+            value = _currentValue
         End If
 
         ' Both ends are clamped, so the needle stays within the sweep.
-        If plValue > _valueEnd Then plValue = _valueEnd
-        If plValue < _valueStart Then plValue = _valueStart
+        If value > _valueEnd Then value = _valueEnd
+        If value < _valueStart Then value = _valueStart
 
         ' Anticlockwise mirrors the value within the range, measuring from _valueEnd back toward
         ' the start.
         If _anticlockwise Then
-            plValue = _valueStart + _valueEnd - plValue
+            value = _valueStart + _valueEnd - value
         End If
 
-        Dim lratio As Double
+        Dim ratio As Double
         If _valueStart = _valueEnd Then
-            lratio = 0
+            ratio = 0
         Else
             ' Example: range 0-200, value 50 gives a ratio of 0.25. With start 45 and rotate 270,
             ' that is 45 + 67.5 = 112.5 degrees.
-            lratio = (plValue - _valueStart) / (_valueEnd - _valueStart)
+            ratio = (value - _valueStart) / (_valueEnd - _valueStart)
         End If
 
         ' Adding 360 before Mod keeps negative start angles down to -359 inside 0-360.
-        Dim angle As Double = (360.0 + (_startDegrees + (lratio * _rotateDegrees))) Mod 360.0
+        Dim angle As Double = (360.0 + (_startDegrees + (ratio * _rotateDegrees))) Mod 360.0
 
         'Draw the pointer
         Dim x, y As Integer
@@ -154,10 +154,10 @@ Friend NotInheritable Class NeedleGauge
         ' Converts the clockwise-from-top angle to a standard counter-clockwise-from-x angle. Sine
         ' is negated below because screen y grows downward. Example: 0 points up and 90 points
         ' right.
-        Dim degree_rad As Double = ((360 - angle + 90) * Math.PI) / 180
+        Dim radians As Double = ((360 - angle + 90) * Math.PI) / 180
 
-        x = CInt(CSng(Math.Cos(degree_rad)) * _radius + _centerX)
-        y = CInt(CSng(Math.Sin(-degree_rad)) * _radius + _centerY)
+        x = CInt(CSng(Math.Cos(radians)) * _radius + _centerX)
+        y = CInt(CSng(Math.Sin(-radians)) * _radius + _centerY)
 
         If x < _centerX AndAlso y > _centerY Then y += 1
 

@@ -426,16 +426,16 @@ Friend NotInheritable Class PeakHoldBarGauge
 		End If
 	End Sub
 
-	Friend Overrides Sub Translate(ByVal x As Integer, ByVal y As Integer)
+	Friend Overrides Sub Translate(ByVal dx As Integer, ByVal dy As Integer)
 		' The base call updates _originX and _originY first, and rectBar is then copied from them,
 		' so this order matters.
-		MyBase.Translate(x, y)
+		MyBase.Translate(dx, dy)
 		rectBar.X = _originX
 		rectBar.Y = _originY
 	End Sub
 
-	Friend Overrides Sub Offset(ByVal x As Integer, ByVal y As Integer, ByVal width As Integer, ByVal height As Integer)
-		MyBase.Offset(x, y, width, height)
+	Friend Overrides Sub Offset(ByVal dx As Integer, ByVal dy As Integer, ByVal dWidth As Integer, ByVal dHeight As Integer)
+		MyBase.Offset(dx, dy, dWidth, dHeight)
 		rectBar.X = _originX
 		rectBar.Y = _originY
 		rectBar.Width = _width

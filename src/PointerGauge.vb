@@ -91,8 +91,7 @@ MustInherit Class PointerGauge
     <Description("Location of the gauge")> _
     Public Property Location() As Point
         Get
-            Dim center As New Point(_centerX, _centerY)
-            Return center
+            Return New Point(_centerX, _centerY)
         End Get
         Set(ByVal value As Point)
             ' Moving the centre shifts the origin by the same amount; the size is unchanged.
@@ -298,8 +297,8 @@ MustInherit Class PointerGauge
         _centerY = CInt(_originY + _radius)
     End Sub
 
-    Friend Overrides Sub Offset(ByVal newLeft As Integer, ByVal newTop As Integer, ByVal newWidth As Integer, ByVal newHeight As Integer)
-        MyBase.Offset(newLeft, newTop, newWidth, newHeight)
+    Friend Overrides Sub Offset(ByVal dx As Integer, ByVal dy As Integer, ByVal dWidth As Integer, ByVal dHeight As Integer)
+        MyBase.Offset(dx, dy, dWidth, dHeight)
         ' The radius is half the smaller side, so a non-square resize still yields a circle that
         ' fits: 80 by 60 gives radius 30 and a centre 30 in from the origin.
         _radius = CSng(If(_width < _height, _width, _height) / 2)

@@ -7,22 +7,22 @@ Imports System.IO
 ''' <summary>
 ''' Slider gauge: a track image with an icon that moves along it in proportion to the current value,
 ''' plus an optional label and peak readout. Label and peak positions are stored in absolute
-''' coordinates but edited as offsets from _gaugePosition.
+''' coordinates but edited as offsets from _bounds.
 ''' </summary>
 <TypeConverter(GetType(BarGaugeConverter))> _
 Friend NotInheritable Class SliderGauge
     Inherits GaugeBase
 
 #Region "Property"
-    Private _gaugePosition As RectangleF
+    Private _bounds As RectangleF
     Private _labelName As String
     Private _labelPosition As RectangleF
     Private _peak As ParseHelpers.ParsedSetting
-    Private _PeakMainHTMLPosition As RectangleF
+    Private _peakRect As RectangleF
     Private _peakValueFontSize As Integer
     Private _peakValueAlignment As StringAlignment
     Private _labelFontColor As Color
-    Private _PeakValueFontColor As Color
+    Private _peakValueFontColor As Color
     Private _labelFontSize As Integer
     Private _showLabel As Boolean
 
@@ -66,7 +66,7 @@ Friend NotInheritable Class SliderGauge
         ' Nothing else sets the text colours, so the text is drawn white as TriggerGauge draws its
         ' value.
         _labelFontColor = Color.White
-        _PeakValueFontColor = Color.White
+        _peakValueFontColor = Color.White
         SetRedrawNeeded(False)
     End Sub
 
@@ -97,15 +97,14 @@ Friend NotInheritable Class SliderGauge
     Public Property GaugeSize As Size
         Get
             ' The getter reads _width/_height, so the setter must keep those and
-            ' _gaugePosition in step.
-            Dim ret As New Size(_width, _height)
-            Return ret
+            ' _bounds in step.
+            Return New Size(_width, _height)
         End Get
         Set(ByVal Value As Size)
-            ' Translate and Offset use _gaugePosition as the anchor for the label and peak
+            ' Translate and Offset use _bounds as the anchor for the label and peak
             ' offsets, so it must track the size and origin fields.
-            _gaugePosition.Width = Value.Width
-            _gaugePosition.Height = Value.Height
+            _bounds.Width = Value.Width
+            _bounds.Height = Value.Height
             _width = Value.Width
             _height = Value.Height
 
@@ -117,14 +116,13 @@ Friend NotInheritable Class SliderGauge
     <Description("Location of the gauge")> _
     Public Property GaugePosition As Point
         Get
-            Dim ret As New Point(_originX, _originY)
-            Return ret
+            Return New Point(_originX, _originY)
         End Get
         Set(ByVal Value As Point)
             ' Label and peak positions are absolute and are not moved here. Their reported offsets
             ' therefore change by the same amount the gauge moves.
-            _gaugePosition.X = Value.X
-            _gaugePosition.Y = Value.Y
+            _bounds.X = Value.X
+            _bounds.Y = Value.Y
             _originX = Value.X
             _originY = Value.Y
 
@@ -310,16 +308,15 @@ Friend NotInheritable Class SliderGauge
     Public Property LabelPosition As Point
         Get
             ' Example: gauge at (100,40) and label at (110,60) reads as offset (10,20).
-            Dim ret As Point = New Point(CInt(_labelPosition.X - _gaugePosition.X), CInt(_labelPosition.Y - _gaugePosition.Y))
-            Return ret
+            Return New Point(CInt(_labelPosition.X - _bounds.X), CInt(_labelPosition.Y - _bounds.Y))
         End Get
         Set(ByVal value As Point)
-            Dim currentPosition As Point = New Point(CInt(_labelPosition.X - _gaugePosition.X), CInt(_labelPosition.Y - _gaugePosition.Y))
-            If currentPosition <> value Then
-                ' Stored back as absolute, so a later move of _gaugePosition shifts the reported
+            Dim currentOffset As Point = New Point(CInt(_labelPosition.X - _bounds.X), CInt(_labelPosition.Y - _bounds.Y))
+            If currentOffset <> value Then
+                ' Stored back as absolute, so a later move of _bounds shifts the reported
                 ' offset rather than the label.
-                _labelPosition.X = value.X + _gaugePosition.X
-                _labelPosition.Y = value.Y + _gaugePosition.Y
+                _labelPosition.X = value.X + _bounds.X
+                _labelPosition.Y = value.Y + _bounds.Y
                 SetRedrawNeeded(True)
             End If
         End Set
@@ -384,15 +381,14 @@ Friend NotInheritable Class SliderGauge
     <DisplayName("Peak Offset")> _
     Public Property PeakOffset As Point
         Get
-            ' Same absolute-storage rule as LabelPosition, anchored on _gaugePosition.
-            Dim ret As Point = New Point(CInt(_PeakMainHTMLPosition.X - _gaugePosition.X), CInt(_PeakMainHTMLPosition.Y - _gaugePosition.Y))
-            Return ret
+            ' Same absolute-storage rule as LabelPosition, anchored on _bounds.
+            Return New Point(CInt(_peakRect.X - _bounds.X), CInt(_peakRect.Y - _bounds.Y))
         End Get
         Set(ByVal value As Point)
-            Dim lastPeakMainPosition As Point = New Point(CInt(_PeakMainHTMLPosition.X - _gaugePosition.X), CInt(_PeakMainHTMLPosition.Y - _gaugePosition.Y))
-            If lastPeakMainPosition.X <> value.X Or lastPeakMainPosition.Y <> value.Y Then
-                _PeakMainHTMLPosition.X = _gaugePosition.X + value.X
-                _PeakMainHTMLPosition.Y = _gaugePosition.Y + value.Y
+            Dim currentOffset As Point = New Point(CInt(_peakRect.X - _bounds.X), CInt(_peakRect.Y - _bounds.Y))
+            If currentOffset.X <> value.X Or currentOffset.Y <> value.Y Then
+                _peakRect.X = _bounds.X + value.X
+                _peakRect.Y = _bounds.Y + value.Y
                 SetRedrawNeeded(True)
             End If
         End Set
@@ -540,13 +536,13 @@ Friend NotInheritable Class SliderGauge
         ' The peak readout shows _peakValue, not _currentValue.
         If _peak.Enabled Then
             If DecimalPlaces = 0 Then
-                DrawText(g, CStr(Math.Round(_peakValue, DecimalPlaces)), _PeakMainHTMLPosition, _peakValueFontSize, _PeakValueFontColor, 600, _peakValueAlignment)
+                DrawText(g, CStr(Math.Round(_peakValue, DecimalPlaces)), _peakRect, _peakValueFontSize, _peakValueFontColor, 600, _peakValueAlignment)
             ElseIf DecimalPlaces = 1 Then
-                DrawText(g, Math.Round(_peakValue, DecimalPlaces).ToString("0.0"), _PeakMainHTMLPosition, _peakValueFontSize, _PeakValueFontColor, 600, _peakValueAlignment)
+                DrawText(g, Math.Round(_peakValue, DecimalPlaces).ToString("0.0"), _peakRect, _peakValueFontSize, _peakValueFontColor, 600, _peakValueAlignment)
             ElseIf DecimalPlaces = 2 Then
-                DrawText(g, Math.Round(_peakValue, DecimalPlaces).ToString("0.00"), _PeakMainHTMLPosition, _peakValueFontSize, _PeakValueFontColor, 600, _peakValueAlignment)
+                DrawText(g, Math.Round(_peakValue, DecimalPlaces).ToString("0.00"), _peakRect, _peakValueFontSize, _peakValueFontColor, 600, _peakValueAlignment)
             Else
-                DrawText(g, Math.Round(_peakValue, DecimalPlaces).ToString("F" & DecimalPlaces.ToString()), _PeakMainHTMLPosition, _peakValueFontSize, _PeakValueFontColor, 600, _peakValueAlignment)
+                DrawText(g, Math.Round(_peakValue, DecimalPlaces).ToString("F" & DecimalPlaces.ToString()), _peakRect, _peakValueFontSize, _peakValueFontColor, 600, _peakValueAlignment)
             End If
         End If
 
@@ -555,53 +551,49 @@ Friend NotInheritable Class SliderGauge
 #End Region
 
 #Region "Paste"
-    Friend Overrides Sub Translate(ByVal OffsetLeft As Integer, ByVal OffsetTop As Integer)
-        MyBase.Translate(OffsetLeft, OffsetTop)
+    Friend Overrides Sub Translate(ByVal dx As Integer, ByVal dy As Integer)
+        MyBase.Translate(dx, dy)
 
-        ' Offsets must be read before _gaugePosition is resynced to the new origin. Reading them
+        ' Offsets must be read before _bounds is resynced to the new origin. Reading them
         ' afterwards would measure from the moved anchor, and the label and peak would stay
         ' behind.
-        Dim peakMainPositionOffsetX As Integer = CInt(_PeakMainHTMLPosition.X - _gaugePosition.X)
+        Dim peakOffsetX As Integer = CInt(_peakRect.X - _bounds.X)
 
-        Dim peakMainPositionOffsetY As Integer = CInt(_PeakMainHTMLPosition.Y - _gaugePosition.Y)
+        Dim peakOffsetY As Integer = CInt(_peakRect.Y - _bounds.Y)
 
         Dim labelPositionX As Integer = LabelPosition.X
         Dim labelPositionY As Integer = LabelPosition.Y
 
-        _gaugePosition.X = _originX
-        _gaugePosition.Y = _originY
+        _bounds.X = _originX
+        _bounds.Y = _originY
 
-        _PeakMainHTMLPosition.X = _gaugePosition.X + peakMainPositionOffsetX
-        _PeakMainHTMLPosition.Y = _gaugePosition.Y + peakMainPositionOffsetY
+        _peakRect.X = _bounds.X + peakOffsetX
+        _peakRect.Y = _bounds.Y + peakOffsetY
         ' Goes through the property so the label is re-stored as absolute relative to the new
         ' anchor.
         LabelPosition = New Point(labelPositionX, labelPositionY)
 
     End Sub
 
-    Friend Overrides Sub Offset(ByVal OffsetWidth As Integer, ByVal OffsetHeight As Integer, ByVal OffsetLeft As Integer, ByVal OffsetTop As Integer)
-        MyBase.Offset(OffsetWidth, OffsetHeight, OffsetLeft, OffsetTop)
+    Friend Overrides Sub Offset(ByVal dx As Integer, ByVal dy As Integer, ByVal dWidth As Integer, ByVal dHeight As Integer)
+        MyBase.Offset(dx, dy, dWidth, dHeight)
 
-        'Update the gauge size range
-        'OffsetWidth = Width of the panel
-        'OffsetHeight = Height of the panel
+        Dim peakOffsetX As Integer = CInt(_peakRect.X - _bounds.X)
 
-        Dim peakMainPositionOffsetX As Integer = CInt(_PeakMainHTMLPosition.X - _gaugePosition.X)
-
-        Dim peakMainPositionOffsetY As Integer = CInt(_PeakMainHTMLPosition.Y - _gaugePosition.Y)
+        Dim peakOffsetY As Integer = CInt(_peakRect.Y - _bounds.Y)
 
         Dim labelPositionX As Integer = LabelPosition.X
         Dim labelPositionY As Integer = LabelPosition.Y
 
         ' Same order as Translate. The offsets are captured first, then the anchor position and
         ' size are resynced from the base fields.
-        _gaugePosition.X = _originX
-        _gaugePosition.Y = _originY
+        _bounds.X = _originX
+        _bounds.Y = _originY
 
-        _gaugePosition.Width = _width
-        _gaugePosition.Height = _height
-        _PeakMainHTMLPosition.X = _gaugePosition.X + peakMainPositionOffsetX
-        _PeakMainHTMLPosition.Y = _gaugePosition.Y + peakMainPositionOffsetY
+        _bounds.Width = _width
+        _bounds.Height = _height
+        _peakRect.X = _bounds.X + peakOffsetX
+        _peakRect.Y = _bounds.Y + peakOffsetY
 
         LabelPosition = New Point(labelPositionX, labelPositionY)
 

@@ -73,8 +73,7 @@ NotInheritable Class TriggerGauge
     Public Property GaugePosition() As PointF
         Get
             ' Returns a Point widened to PointF; the setter rounds back with CInt.
-            Dim position As New Point(_originX, _originY)
-            Return position
+            Return New Point(_originX, _originY)
         End Get
         Set(ByVal value As PointF)
             ' Image position and origin are kept equal.
@@ -131,8 +130,7 @@ NotInheritable Class TriggerGauge
     <Browsable(False)> _
     Public Property ValuePosition() As Point
         Get
-            Dim position As New Point(_valueX, _valueY)
-            Return position
+            Return New Point(_valueX, _valueY)
         End Get
         Set(ByVal value As Point)
             If _valueX <> value.X Or _valueY <> value.Y Then
@@ -220,14 +218,14 @@ NotInheritable Class TriggerGauge
         If _isTriggered Then
             If _triggerImage IsNot Nothing Then
                 Dim rectangle As Rectangle
-                Dim m_ialpha As New ImageAttributes
+                Dim attributes As New ImageAttributes
 
                 ' Make the background transparent.
-                m_ialpha.SetColorKey(Color.FromArgb(255, 0, 0), Color.FromArgb(255, 0, 0))
+                attributes.SetColorKey(Color.FromArgb(255, 0, 0), Color.FromArgb(255, 0, 0))
 
                 rectangle = New Rectangle(_imageX, _imageY, _triggerImage.Width, _triggerImage.Height)
-                painter.DrawImage(_triggerImage, rectangle, 0, 0, _triggerImage.Width, _triggerImage.Height, GraphicsUnit.Pixel, m_ialpha)
-                m_ialpha.Dispose()
+                painter.DrawImage(_triggerImage, rectangle, 0, 0, _triggerImage.Width, _triggerImage.Height, GraphicsUnit.Pixel, attributes)
+                attributes.Dispose()
             End If
             If _showValue Then
                 ' The value is rounded to a whole number and centred in a 60 by 60 box at the
@@ -244,9 +242,9 @@ NotInheritable Class TriggerGauge
         _imageY = _originY
     End Sub
 
-    Friend Overrides Sub Offset(ByVal newLeft As Integer, ByVal newTop As Integer, ByVal newWidth As Integer, ByVal newHeight As Integer)
+    Friend Overrides Sub Offset(ByVal dx As Integer, ByVal dy As Integer, ByVal dWidth As Integer, ByVal dHeight As Integer)
         ' Same rule after a resize as after a move.
-        MyBase.Offset(newLeft, newTop, newWidth, newHeight)
+        MyBase.Offset(dx, dy, dWidth, dHeight)
         _imageX = _originX
         _imageY = _originY
     End Sub
