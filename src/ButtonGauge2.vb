@@ -41,7 +41,7 @@ Friend NotInheritable Class ButtonGauge2
                ParseHelpers.ParseInteger(rowstring(8)), ParseHelpers.ParseInteger(rowstring(9)), ParseHelpers.DecodeNewlines(rowstring(10)))
     End Sub
 #End Region
-#Region "Property"
+#Region "Properties"
     Public Overrides ReadOnly Property GaugeTypeName As String
         Get
             Return "HTML5 Push Button"
@@ -64,7 +64,7 @@ Friend NotInheritable Class ButtonGauge2
     End Property
 
 #End Region
-#Region "Class-Library"
+#Region "Serializing and drawing"
     Friend Overrides Function ToLogLine() As String
         ' Indexes 0-10 are filled. values(11) stays Nothing and is written as a trailing empty
         ' field.

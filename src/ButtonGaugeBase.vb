@@ -10,7 +10,7 @@ Imports System.IO
 Friend MustInherit Class ButtonGaugeBase
     Inherits GaugeBase
 
-#Region "Property"
+#Region "Properties"
     Friend _clickRect As RectangleF
     Friend _imageOffsetX As Integer
     Friend _imageOffsetY As Integer
@@ -81,7 +81,7 @@ Friend MustInherit Class ButtonGaugeBase
     End Property
 #End Region
 
-#Region "Paste"
+#Region "Moving and resizing"
     Friend Overrides Sub Translate(ByVal dx As Integer, ByVal dy As Integer)
         MyBase.Translate(dx, dy)
         ' Resyncs the click area from the origin after the base call, keeping the two identical.

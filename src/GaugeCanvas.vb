@@ -35,15 +35,15 @@ Friend NotInheritable Class GaugeCanvas
     Public Sub New(ByVal filename As String)
         Name = StringResolver.Resolve(-858190424)
         Dim menu As New ContextMenuStrip
-        menu.Items.Add(StringResolver.Resolve(-858190405), GaugeResources.GetBitmap5())
+        menu.Items.Add(StringResolver.Resolve(-858190405), GaugeResources.GetMenuTitleBitmap())
         menu.Items.Add(New ToolStripSeparator)
-        menu.Items.Add(StringResolver.Resolve(-858190445), GaugeResources.GetBitmap3(), AddressOf DuplicateSelected)
-        menu.Items.Add(StringResolver.Resolve(-858190362), GaugeResources.GetBitmap4(), AddressOf DeleteSelected)
+        menu.Items.Add(StringResolver.Resolve(-858190445), GaugeResources.GetCopyBitmap(), AddressOf DuplicateSelected)
+        menu.Items.Add(StringResolver.Resolve(-858190362), GaugeResources.GetDeleteBitmap(), AddressOf DeleteSelected)
         menu.Items.Add(New ToolStripSeparator)
-        menu.Items.Add(StringResolver.Resolve(-858190351), GaugeResources.GetBitmap7(), AddressOf MoveGaugeToBack)
-        menu.Items.Add(StringResolver.Resolve(-858190388), GaugeResources.GetBitmap2(), AddressOf MoveGaugeToFront)
+        menu.Items.Add(StringResolver.Resolve(-858190351), GaugeResources.GetSendBackwardBitmap(), AddressOf MoveGaugeToBack)
+        menu.Items.Add(StringResolver.Resolve(-858190388), GaugeResources.GetBringForwardBitmap(), AddressOf MoveGaugeToFront)
         menu.Items.Add(New ToolStripSeparator)
-        menu.Items.Add(New ToolStripMenuItem(StringResolver.Resolve(-858190375), GaugeResources.GetBitmap1(), New ToolStripItem() {New ToolStripMenuItem(StringResolver.Resolve(-858190833), Nothing, AddressOf AddSAE2Gauge), New ToolStripMenuItem(StringResolver.Resolve(-858190821), Nothing, AddressOf AddLabelGauge), New ToolStripMenuItem(StringResolver.Resolve(-858190813), Nothing, AddressOf AddArcGauge), New ToolStripMenuItem(StringResolver.Resolve(-858190736), Nothing, AddressOf AddLineGauge), New ToolStripMenuItem(StringResolver.Resolve(-858190784), Nothing, AddressOf AddStaticImage), New ToolStripMenuItem(StringResolver.Resolve(-858190756), Nothing, AddressOf AddReact2PCGauge), New ToolStripMenuItem(StringResolver.Resolve(-858190680), Nothing, AddressOf AddImageCapacityGauge), New ToolStripMenuItem(StringResolver.Resolve(-858190714), Nothing, AddressOf AddRelayGauge)}))
+        menu.Items.Add(New ToolStripMenuItem(StringResolver.Resolve(-858190375), GaugeResources.GetAddGaugeBitmap(), New ToolStripItem() {New ToolStripMenuItem(StringResolver.Resolve(-858190833), Nothing, AddressOf AddSAE2Gauge), New ToolStripMenuItem(StringResolver.Resolve(-858190821), Nothing, AddressOf AddLabelGauge), New ToolStripMenuItem(StringResolver.Resolve(-858190813), Nothing, AddressOf AddArcGauge), New ToolStripMenuItem(StringResolver.Resolve(-858190736), Nothing, AddressOf AddLineGauge), New ToolStripMenuItem(StringResolver.Resolve(-858190784), Nothing, AddressOf AddStaticImage), New ToolStripMenuItem(StringResolver.Resolve(-858190756), Nothing, AddressOf AddReact2PCGauge), New ToolStripMenuItem(StringResolver.Resolve(-858190680), Nothing, AddressOf AddImageCapacityGauge), New ToolStripMenuItem(StringResolver.Resolve(-858190714), Nothing, AddressOf AddRelayGauge)}))
         ContextMenuStrip = menu
 
         _filename = filename
@@ -216,28 +216,28 @@ Friend NotInheritable Class GaugeCanvas
     End Sub
 
     Private Sub AddArcGauge()
-        AddGauge(GaugeResources.GetString3())
+        AddGauge(GaugeResources.GetArcGaugeDefault())
     End Sub
     Private Sub AddLabelGauge()
-        AddGauge(GaugeResources.GetString4())
+        AddGauge(GaugeResources.GetLabelGaugeDefault())
     End Sub
     Private Sub AddLineGauge()
-        AddGauge(GaugeResources.GetString2())
+        AddGauge(GaugeResources.GetLineGaugeDefault())
     End Sub
     Private Sub AddReact2PCGauge()
-        AddGauge(GaugeResources.GetString1())
+        AddGauge(GaugeResources.GetReact2PCGaugeDefault())
     End Sub
     Private Sub AddImageCapacityGauge()
-        AddGauge(GaugeResources.GetString7())
+        AddGauge(GaugeResources.GetImageCapacityGaugeDefault())
     End Sub
     Private Sub AddSAE2Gauge()
-        AddGauge(GaugeResources.GetString5())
+        AddGauge(GaugeResources.GetSAE2GaugeDefault())
     End Sub
     Private Sub AddStaticImage()
-        AddGauge(GaugeResources.GetString8())
+        AddGauge(GaugeResources.GetStaticImageDefault())
     End Sub
     Private Sub AddRelayGauge()
-        AddGauge(GaugeResources.GetString6())
+        AddGauge(GaugeResources.GetRelayGaugeDefault())
     End Sub
     'draw controls
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
@@ -379,7 +379,7 @@ Friend NotInheritable Class GaugeCanvas
                     ' Resize cursors are shown only over the gauge with _isSelected, matching the
                     ' hit zones OnMouseDown would choose.
                     If gauge._isSelected Then
-                        Select Case DetermineMode(rect, e.X, e.Y)
+                        Select Case DetermineHitZone(rect, e.X, e.Y)
                             Case HitZone.North, HitZone.South
                                 Cursor = Cursors.SizeNS
                                 ChangeCursor = False
@@ -444,31 +444,31 @@ Friend NotInheritable Class GaugeCanvas
     ''' point with x&lt;13 and y&lt;23 is NorthWest. Right and Bottom are exclusive, so East covers
     ''' only the last two pixel columns inside the rectangle.
     ''' </summary>
-    Private Function DetermineMode(ByVal rectangle As Rectangle, ByVal x As Integer, ByVal y As Integer) As HitZone
-        Dim MarginForPointerConversion As Integer = 3
-        If (y < rectangle.Top + MarginForPointerConversion) Then
-            If (x < rectangle.Left + MarginForPointerConversion) Then
+    Private Function DetermineHitZone(ByVal rectangle As Rectangle, ByVal x As Integer, ByVal y As Integer) As HitZone
+        Dim EdgeMargin As Integer = 3
+        If (y < rectangle.Top + EdgeMargin) Then
+            If (x < rectangle.Left + EdgeMargin) Then
                 Return HitZone.NorthWest
             End If
-            If (x > rectangle.Right - MarginForPointerConversion) Then
+            If (x > rectangle.Right - EdgeMargin) Then
                 Return HitZone.NorthEast
             End If
             Return HitZone.North
         End If
 
-        If (y > rectangle.Bottom - MarginForPointerConversion) Then
-            If (x < rectangle.Left + MarginForPointerConversion) Then
+        If (y > rectangle.Bottom - EdgeMargin) Then
+            If (x < rectangle.Left + EdgeMargin) Then
                 Return HitZone.SouthWest
             End If
-            If (x > rectangle.Right - MarginForPointerConversion) Then
+            If (x > rectangle.Right - EdgeMargin) Then
                 Return HitZone.SouthEast
             End If
             Return HitZone.South
         Else
-            If (x < rectangle.Left + MarginForPointerConversion) Then
+            If (x < rectangle.Left + EdgeMargin) Then
                 Return HitZone.West
             End If
-            If (x > rectangle.Right - MarginForPointerConversion) Then
+            If (x > rectangle.Right - EdgeMargin) Then
                 Return HitZone.East
             End If
         End If
@@ -487,7 +487,7 @@ Friend NotInheritable Class GaugeCanvas
                 ' 0, which turns the ratio lock off.
                 gauge._aspectRatio = If(gauge._width = 0 Or gauge._height = 0, 0.0, gauge._width / gauge._height)
                 gauge._isPressed = True
-                gauge._hitZone = DetermineMode(rect, e.X, e.Y)
+                gauge._hitZone = DetermineHitZone(rect, e.X, e.Y)
                 FocusHasBeenEstablished = True
                 If gauge._isSelected = False Then
                     gauge._isSelected = True

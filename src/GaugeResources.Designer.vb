@@ -42,7 +42,7 @@ Friend Module GaugeResources
     '''<summary>
     '''  Looks up a localized resource of type System.Drawing.Bitmap.
     '''</summary>
-    Friend Function GetBitmap1() As System.Drawing.Bitmap
+    Friend Function GetAddGaugeBitmap() As System.Drawing.Bitmap
         Dim obj As Object = GetResourceManager().GetObject(StringResolver.Resolve(-858190375), resourceCulture)
         Return CType(obj, System.Drawing.Bitmap)
     End Function
@@ -50,7 +50,7 @@ Friend Module GaugeResources
     '''<summary>
     '''  Looks up a localized resource of type System.Drawing.Bitmap.
     '''</summary>
-    Friend Function GetBitmap2() As System.Drawing.Bitmap
+    Friend Function GetBringForwardBitmap() As System.Drawing.Bitmap
         Dim obj As Object = GetResourceManager().GetObject(StringResolver.Resolve(-858187691), resourceCulture)
         Return CType(obj, System.Drawing.Bitmap)
     End Function
@@ -58,7 +58,7 @@ Friend Module GaugeResources
     '''<summary>
     '''  Looks up a localized resource of type System.Drawing.Bitmap.
     '''</summary>
-    Friend Function GetBitmap3() As System.Drawing.Bitmap
+    Friend Function GetCopyBitmap() As System.Drawing.Bitmap
         Dim obj As Object = GetResourceManager().GetObject(StringResolver.Resolve(-858190445), resourceCulture)
         Return CType(obj, System.Drawing.Bitmap)
     End Function
@@ -66,63 +66,63 @@ Friend Module GaugeResources
     '''<summary>
     '''  Looks up a localized string.
     '''</summary>
-    Friend Function GetString1() As String
+    Friend Function GetReact2PCGaugeDefault() As String
         Return GetResourceManager().GetString(StringResolver.Resolve(-858187616), resourceCulture)
     End Function
 
     '''<summary>
     '''  Looks up a localized string.
     '''</summary>
-    Friend Function GetString2() As String
+    Friend Function GetLineGaugeDefault() As String
         Return GetResourceManager().GetString(StringResolver.Resolve(-858187590), resourceCulture)
     End Function
 
     '''<summary>
     '''  Looks up a localized string.
     '''</summary>
-    Friend Function GetString3() As String
+    Friend Function GetArcGaugeDefault() As String
         Return GetResourceManager().GetString(StringResolver.Resolve(-858187632), resourceCulture)
     End Function
 
     '''<summary>
     '''  Looks up a localized string.
     '''</summary>
-    Friend Function GetString4() As String
+    Friend Function GetLabelGaugeDefault() As String
         Return GetResourceManager().GetString(StringResolver.Resolve(-858187530), resourceCulture)
     End Function
 
     '''<summary>
     '''  Looks up a localized string.
     '''</summary>
-    Friend Function GetString5() As String
+    Friend Function GetSAE2GaugeDefault() As String
         Return GetResourceManager().GetString(StringResolver.Resolve(-858187575), resourceCulture)
     End Function
 
     '''<summary>
     '''  Looks up a localized string.
     '''</summary>
-    Friend Function GetString6() As String
+    Friend Function GetRelayGaugeDefault() As String
         Return GetResourceManager().GetString(StringResolver.Resolve(-858185949), resourceCulture)
     End Function
 
     '''<summary>
     '''  Looks up a localized string.
     '''</summary>
-    Friend Function GetString7() As String
+    Friend Function GetImageCapacityGaugeDefault() As String
         Return GetResourceManager().GetString(StringResolver.Resolve(-858185921), resourceCulture)
     End Function
 
     '''<summary>
     '''  Looks up a localized string.
     '''</summary>
-    Friend Function GetString8() As String
+    Friend Function GetStaticImageDefault() As String
         Return GetResourceManager().GetString(StringResolver.Resolve(-858185965), resourceCulture)
     End Function
 
     '''<summary>
     '''  Looks up a localized resource of type System.Drawing.Bitmap.
     '''</summary>
-    Friend Function GetBitmap4() As System.Drawing.Bitmap
+    Friend Function GetDeleteBitmap() As System.Drawing.Bitmap
         Dim obj As Object = GetResourceManager().GetObject(StringResolver.Resolve(-858185880), resourceCulture)
         Return CType(obj, System.Drawing.Bitmap)
     End Function
@@ -130,7 +130,7 @@ Friend Module GaugeResources
     '''<summary>
     '''  Looks up a localized resource of type System.Drawing.Bitmap.
     '''</summary>
-    Friend Function GetBitmap5() As System.Drawing.Bitmap
+    Friend Function GetMenuTitleBitmap() As System.Drawing.Bitmap
         Dim obj As Object = GetResourceManager().GetObject(StringResolver.Resolve(-858185859), resourceCulture)
         Return CType(obj, System.Drawing.Bitmap)
     End Function
@@ -138,7 +138,7 @@ Friend Module GaugeResources
     '''<summary>
     '''  Looks up a localized resource of type System.Drawing.Bitmap.
     '''</summary>
-    Friend Function GetBitmap6() As System.Drawing.Bitmap
+    Friend Function GetPaintBitmap() As System.Drawing.Bitmap
         Dim obj As Object = GetResourceManager().GetObject(StringResolver.Resolve(-858185920), resourceCulture)
         Return CType(obj, System.Drawing.Bitmap)
     End Function
@@ -146,7 +146,7 @@ Friend Module GaugeResources
     '''<summary>
     '''  Looks up a localized resource of type System.Drawing.Bitmap.
     '''</summary>
-    Friend Function GetBitmap7() As System.Drawing.Bitmap
+    Friend Function GetSendBackwardBitmap() As System.Drawing.Bitmap
         Dim obj As Object = GetResourceManager().GetObject(StringResolver.Resolve(-858185900), resourceCulture)
         Return CType(obj, System.Drawing.Bitmap)
     End Function
@@ -154,7 +154,7 @@ Friend Module GaugeResources
     '''<summary>
     '''  Looks up a localized resource of type System.Drawing.Bitmap.
     '''</summary>
-    Friend Function GetBitmap8() As System.Drawing.Bitmap
+    Friend Function GetTestBitmap() As System.Drawing.Bitmap
         Dim obj As Object = GetResourceManager().GetObject(StringResolver.Resolve(-858185819), resourceCulture)
         Return CType(obj, System.Drawing.Bitmap)
     End Function

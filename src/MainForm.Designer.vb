@@ -296,7 +296,7 @@ Partial Class MainForm
         '
         Me.TestCurrentButton.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.TestCurrentButton.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.TestCurrentButton.Image = GaugeResources.GetBitmap8()
+        Me.TestCurrentButton.Image = GaugeResources.GetTestBitmap()
         Me.TestCurrentButton.Location = New System.Drawing.Point(635, 27)
         Me.TestCurrentButton.Name = "TestCurrentButton"
         Me.TestCurrentButton.Size = New System.Drawing.Size(37, 23)
@@ -390,7 +390,7 @@ Partial Class MainForm
         'PaintButton
         '
         Me.PaintButton.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.PaintButton.Image = GaugeResources.GetBitmap6()
+        Me.PaintButton.Image = GaugeResources.GetPaintBitmap()
         Me.PaintButton.Location = New System.Drawing.Point(173, 89)
         Me.PaintButton.Name = "PaintButton"
         Me.PaintButton.Size = New System.Drawing.Size(23, 23)

@@ -74,7 +74,7 @@ Friend NotInheritable Class NeedleGauge
                ParseHelpers.DecodeNewlines(rowstring(20)))
     End Sub
 #End Region
-#Region "Class-Library"
+#Region "Serializing"
     Public Overrides ReadOnly Property GaugeTypeName As String
         Get
             Return StringResolver.Resolve(-858191621)
@@ -114,7 +114,7 @@ Friend NotInheritable Class NeedleGauge
 
     End Function
 
-#Region "Events"
+#Region "Drawing"
     Friend Overrides Sub DrawGauge(ByRef g As Graphics)
 
         '-- Linear ----------------------------------------------------------------------------------------

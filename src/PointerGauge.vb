@@ -50,7 +50,7 @@ MustInherit Class PointerGauge
         Return GaugeValueEnd
     End Function
 
-#Region "_new_props"
+#Region "Properties"
 
     <DisplayName("Log Reference")> _
     <Description("Is the LogReference field as per your data.xml")> _

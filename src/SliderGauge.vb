@@ -13,7 +13,7 @@ Imports System.IO
 Friend NotInheritable Class SliderGauge
     Inherits GaugeBase
 
-#Region "Property"
+#Region "Properties"
     Private _bounds As RectangleF
     Private _labelName As String
     Private _labelPosition As RectangleF
@@ -427,7 +427,7 @@ Friend NotInheritable Class SliderGauge
     End Property
 
 #End Region
-#Region "Class-Library"
+#Region "Serializing and drawing"
     Friend Overrides Function ToLogLine() As String
         ' Field order is the settings line format, and the reader depends on these positions.
         ' Indexes 0-24 are filled. values(25) stays Nothing, which String.Join writes as empty, so
@@ -550,7 +550,7 @@ Friend NotInheritable Class SliderGauge
 
 #End Region
 
-#Region "Paste"
+#Region "Moving and resizing"
     Friend Overrides Sub Translate(ByVal dx As Integer, ByVal dy As Integer)
         MyBase.Translate(dx, dy)
 

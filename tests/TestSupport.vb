@@ -17,9 +17,15 @@ Friend Module TestSupport
         Return folder
     End Function
 
-    ''' <summary>The default line of the canvas menu's Add item n (GaugeResources.GetStringN).</summary>
+    ''' <summary>
+    ''' Default line n of the canvas menu's Add items: 1 push button, 2 needle, 3 arc, 4 labelled,
+    ''' 5 button, 6 slider, 7 bar, 8 trigger.
+    ''' </summary>
     Friend Function DefaultLine(ByVal n As Integer) As String
-        Return CStr(GetType(GaugeResources).GetMethod("GetString" & n, BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(Nothing, Nothing))
+        Dim lines() As String = {GaugeResources.GetReact2PCGaugeDefault(), GaugeResources.GetLineGaugeDefault(), GaugeResources.GetArcGaugeDefault(),
+            GaugeResources.GetLabelGaugeDefault(), GaugeResources.GetSAE2GaugeDefault(), GaugeResources.GetRelayGaugeDefault(),
+            GaugeResources.GetImageCapacityGaugeDefault(), GaugeResources.GetStaticImageDefault()}
+        Return lines(n - 1)
     End Function
 
     Friend Function DefaultFields(ByVal n As Integer) As String()
