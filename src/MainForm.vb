@@ -38,10 +38,10 @@ Friend NotInheritable Class MainForm : Inherits System.Windows.Forms.Form
             Return
         End If
         ' Restores the sizes that FormClosing stores.
-        Me.Size = SettingsHolder.GetSettings().FormSize
-        SplitContainer1.SplitterDistance = SettingsHolder.GetSettings().SplitContainer1Size
-        SplitContainer2.SplitterDistance = SettingsHolder.GetSettings().SplitContainer2Size
-        SplitContainer3.SplitterDistance = SettingsHolder.GetSettings().SplitContainer3Size
+        Me.Size = My.Settings.FormSize
+        SplitContainer1.SplitterDistance = My.Settings.SplitContainer1Size
+        SplitContainer2.SplitterDistance = My.Settings.SplitContainer2Size
+        SplitContainer3.SplitterDistance = My.Settings.SplitContainer3Size
 
         RefreshTemplates()
         ' No template is selected at startup, so no canvas exists until the user picks one.
@@ -524,11 +524,11 @@ Friend NotInheritable Class MainForm : Inherits System.Windows.Forms.Form
                 End If
             End If
         End If
-        SettingsHolder.GetSettings().FormSize = Me.Size
-        SettingsHolder.GetSettings().SplitContainer1Size = SplitContainer1.SplitterDistance
-        SettingsHolder.GetSettings().SplitContainer2Size = SplitContainer2.SplitterDistance
-        SettingsHolder.GetSettings().SplitContainer3Size = SplitContainer3.SplitterDistance
-        SettingsHolder.GetSettings().Save()
+        My.Settings.FormSize = Me.Size
+        My.Settings.SplitContainer1Size = SplitContainer1.SplitterDistance
+        My.Settings.SplitContainer2Size = SplitContainer2.SplitterDistance
+        My.Settings.SplitContainer3Size = SplitContainer3.SplitterDistance
+        My.Settings.Save()
 
     End Sub
 
