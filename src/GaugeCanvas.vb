@@ -544,7 +544,7 @@ Friend NotInheritable Class GaugeCanvas
         End If
         Return MyBase.ProcessCmdKey(msg, keyData)
     End Function
-    Private Function MoveSelection(ByVal movementvalue As Integer) As Boolean
+    Private Function MoveSelection(ByVal direction As Integer) As Boolean
         For index As Integer = 0 To Gauges.Count - 1
             Dim gauge As GaugeBase = Gauges.Item(index)
             If gauge._isSelected Then
@@ -553,7 +553,7 @@ Friend NotInheritable Class GaugeCanvas
                 ' Wraps around the list. Example: with 5 gauges, moving +1 from index 4 gives 5,
                 ' which becomes 0. The loop index change is harmless because the function returns
                 ' right after.
-                index += movementvalue
+                index += direction
                 If index < 0 Then
                     index += Gauges.Count
                 ElseIf index >= Gauges.Count Then

@@ -141,11 +141,11 @@ Friend Class LabelledGauge
             Return StringResolver.Resolve(-858191348)
         End Get
         Set(value As String)
-            Dim ls As Boolean = False
+            Dim show As Boolean = False
             ' Any other text, including Nothing or an empty string, turns the label off.
-            If value = StringResolver.Resolve(-858191302) Then ls = True
-            If _showLabel <> ls Then
-                _showLabel = ls
+            If value = StringResolver.Resolve(-858191302) Then show = True
+            If _showLabel <> show Then
+                _showLabel = show
                 SetRedrawNeeded(True)
             End If
         End Set
@@ -191,8 +191,8 @@ Friend Class LabelledGauge
             Return New Point(CInt(_labelRect.X - _bounds.X), CInt(_labelRect.Y - _bounds.Y))
         End Get
         Set(value As Point)
-            Dim lt As New Point(CInt(_labelRect.X - _bounds.X), CInt(_labelRect.Y - _bounds.Y))
-            If lt <> value Then
+            Dim current As New Point(CInt(_labelRect.X - _bounds.X), CInt(_labelRect.Y - _bounds.Y))
+            If current <> value Then
                 ' The offset is turned back into an absolute position against the current _bounds.
                 _labelRect.X = value.X + _bounds.X
                 _labelRect.Y = value.Y + _bounds.Y
@@ -211,10 +211,10 @@ Friend Class LabelledGauge
             Return StringResolver.Resolve(-858191348)
         End Get
         Set(value As String)
-            Dim ls As Boolean = False
-            If value = StringResolver.Resolve(-858191302) Then ls = True
-            If _showUnits <> ls Then
-                _showUnits = ls
+            Dim show As Boolean = False
+            If value = StringResolver.Resolve(-858191302) Then show = True
+            If _showUnits <> show Then
+                _showUnits = show
                 SetRedrawNeeded(True)
             End If
         End Set
@@ -258,8 +258,8 @@ Friend Class LabelledGauge
             Return New Point(CInt(_unitsRect.X - _bounds.X), CInt(_unitsRect.Y - _bounds.Y))
         End Get
         Set(value As Point)
-            Dim lt As New Point(CInt(_unitsRect.X - _bounds.X), CInt(_unitsRect.Y - _bounds.Y))
-            If lt <> value Then
+            Dim current As New Point(CInt(_unitsRect.X - _bounds.X), CInt(_unitsRect.Y - _bounds.Y))
+            If current <> value Then
                 _unitsRect.X = value.X + _bounds.X
                 _unitsRect.Y = value.Y + _bounds.Y
                 SetRedrawNeeded(True)
@@ -328,22 +328,22 @@ Friend Class LabelledGauge
         End Get
         Set(value As String)
             ' Unrecognised text falls through to None and disables the peak.
-            Dim tempOption As ParseHelpers.PeakMode
+            Dim newMode As ParseHelpers.PeakMode
             Select Case value
                 Case StringResolver.Resolve(-858189983)
                     ' Enabled is written on every call, but a redraw is flagged only when Mode
                     ' changes.
                     _peakSetting.Enabled = True
-                    tempOption = ParseHelpers.PeakMode.Show
+                    newMode = ParseHelpers.PeakMode.Show
                 Case StringResolver.Resolve(-858190049)
                     _peakSetting.Enabled = True
-                    tempOption = ParseHelpers.PeakMode.CurrentValue
+                    newMode = ParseHelpers.PeakMode.CurrentValue
                 Case Else
                     _peakSetting.Enabled = False
-                    tempOption = ParseHelpers.PeakMode.None
+                    newMode = ParseHelpers.PeakMode.None
             End Select
-            If tempOption <> _peakSetting.Mode Then
-                _peakSetting.Mode = tempOption
+            If newMode <> _peakSetting.Mode Then
+                _peakSetting.Mode = newMode
                 SetRedrawNeeded(True)
             End If
         End Set

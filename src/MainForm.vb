@@ -279,12 +279,12 @@ Friend NotInheritable Class MainForm : Inherits System.Windows.Forms.Form
         End Try
 
     End Sub
-    Private Sub SetGaugeByName(ByVal thename As String)
+    Private Sub SetGaugeByName(ByVal selectedName As String)
         ' Only the gauge whose name matches stays locked. If several gauges share a name, each is
         ' selected in turn and the last one wins.
         For Each gauge As GaugeBase In SelectedCanvas.Gauges
             gauge._isSelected = False
-            If gauge.GaugeName = thename Then
+            If gauge.GaugeName = selectedName Then
                 gauge._isSelected = True
                 OnGaugeSelected(gauge)
             End If
