@@ -77,9 +77,9 @@ Friend NotInheritable Class GaugeCanvas
                     Case StringResolver.Resolve(-858192907)
                         ' SetImageName leaves _background as Nothing when the image cannot be
                         ' found, so a missing picture stops the load here.
-                        SetImageName(strings(1).ToString)
+                        SetImageName(strings(1))
                         If _background Is Nothing Then
-                            Throw New Exception(StringResolver.Resolve(-858192957) & filename & StringResolver.Resolve(-858192936) & Program.TemplateFolder & StringResolver.Resolve(-858191339) & strings(1).ToString)
+                            Throw New Exception(StringResolver.Resolve(-858192957) & filename & StringResolver.Resolve(-858192936) & Program.TemplateFolder & StringResolver.Resolve(-858191339) & strings(1))
                         End If
                         ' The header ends at the background entry. That entry is not added to
                         ' _header because SaveTo writes it again from GetImageName.
