@@ -25,8 +25,8 @@ Friend NotInheritable Class GaugeCanvas
     Private _background As Image
     Public Gauges As New List(Of GaugeBase)
     ''' <summary>
-    ''' While this holds a text layout, the cursor shows a cross, and releasing the mouse applies it to
-    ''' the gauge with _isSelected.
+    ''' While this holds a text layout, the cursor shows a cross, and releasing the mouse applies it
+    ''' to the gauge with _isSelected.
     ''' </summary>
     Private _copiedLayout As TextLayoutOptions
     ''' <summary>Set with every gauge's flag by SetAllModified, so it holds when no gauge is left.</summary>
@@ -705,8 +705,8 @@ Friend NotInheritable Class GaugeCanvas
         Next
     End Sub
     ''' <summary>
-    ''' The first call takes the text layout from the gauge with _isSelected, and stays Nothing if there
-    ''' is none. The next call clears it.
+    ''' The first call takes the text layout from the gauge with _isSelected, and stays Nothing if
+    ''' there is none. The next call clears it.
     ''' </summary>
     Public Sub ToggleLinkSource()
         If _copiedLayout Is Nothing Then

@@ -141,7 +141,8 @@ Friend Module ParseHelpers
 
     ''' <summary>
     ''' Opens a file dialog on the pictures in the templates folder and returns the chosen file's
-    ''' name, which the image setters resolve against Program.TemplateFolder. Cancel keeps the value.
+    ''' name, which the image setters resolve against Program.TemplateFolder. Cancel keeps the
+    ''' value.
     ''' </summary>
     Friend NotInheritable Class OpenFilteredFileName : Inherits UITypeEditor
         Public Overrides Function GetEditStyle(ByVal context As ITypeDescriptorContext) As UITypeEditorEditStyle

@@ -184,8 +184,8 @@ MustInherit Class PointerGauge
         Set(ByVal value As String)
             If value <> _capImageFile Then
                 _capImageFile = value
-                ' The file name is resolved under TemplateFolder. A missing file clears the image but
-                ' keeps the name.
+                ' The file name is resolved under TemplateFolder. A missing file clears the image
+                ' but keeps the name.
                 _capImage?.Dispose()
                 If File.Exists(TemplateFolder & "\" & _capImageFile) Then
                     _capImage = New Bitmap(Path.Combine(TemplateFolder, _capImageFile))
